@@ -246,6 +246,12 @@ Public Class Box
     mComm.ZAPAsync(ch)
   End Sub
   Public Sub StartMonitor()
+    Try
+      Connect()
+    Catch ex As StatusException
+      InvokeAction(Of Box.ExceptionRaisedEventArgs)(AddressOf OnExceptionRaised, New Box.ExceptionRaisedEventArgs(ex))
+      Return
+    End Try
     mMonitor.Start()
   End Sub
   ''' <summary>
