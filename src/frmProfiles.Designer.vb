@@ -41,7 +41,7 @@ Partial Class frmProfiles
         'lbProfiles
         '
         Me.lbProfiles.Location = New System.Drawing.Point(12, 12)
-        Me.lbProfiles.Size = New System.Drawing.Size(160, 186)
+        Me.lbProfiles.Size = New System.Drawing.Size(160, 225)
         Me.lbProfiles.FormattingEnabled = True
         Me.lbProfiles.Name = "lbProfiles"
         Me.lbProfiles.TabIndex = 0
@@ -126,15 +126,15 @@ Partial Class frmProfiles
         'rbEnigma1
         '
         Me.rbEnigma1.Location = New System.Drawing.Point(260, 155)
-        Me.rbEnigma1.AutoSize = True
+        Me.rbEnigma1.Size = New System.Drawing.Size(80, 20)
         Me.rbEnigma1.Text = "Enigma 1"
         Me.rbEnigma1.Name = "rbEnigma1"
         Me.rbEnigma1.TabIndex = 11
         '
         'rbEnigma2
         '
-        Me.rbEnigma2.Location = New System.Drawing.Point(340, 155)
-        Me.rbEnigma2.AutoSize = True
+        Me.rbEnigma2.Location = New System.Drawing.Point(345, 155)
+        Me.rbEnigma2.Size = New System.Drawing.Size(80, 20)
         Me.rbEnigma2.Text = "Enigma 2"
         Me.rbEnigma2.Checked = True
         Me.rbEnigma2.Name = "rbEnigma2"
@@ -142,7 +142,7 @@ Partial Class frmProfiles
         '
         'btnAdd
         '
-        Me.btnAdd.Location = New System.Drawing.Point(185, 175)
+        Me.btnAdd.Location = New System.Drawing.Point(185, 185)
         Me.btnAdd.Size = New System.Drawing.Size(75, 23)
         Me.btnAdd.Text = "Add"
         Me.btnAdd.UseVisualStyleBackColor = True
@@ -151,7 +151,7 @@ Partial Class frmProfiles
         '
         'btnSave
         '
-        Me.btnSave.Location = New System.Drawing.Point(266, 175)
+        Me.btnSave.Location = New System.Drawing.Point(266, 185)
         Me.btnSave.Size = New System.Drawing.Size(75, 23)
         Me.btnSave.Text = "Save"
         Me.btnSave.UseVisualStyleBackColor = True
@@ -160,7 +160,7 @@ Partial Class frmProfiles
         '
         'btnDelete
         '
-        Me.btnDelete.Location = New System.Drawing.Point(347, 175)
+        Me.btnDelete.Location = New System.Drawing.Point(347, 185)
         Me.btnDelete.Size = New System.Drawing.Size(75, 23)
         Me.btnDelete.Text = "Delete"
         Me.btnDelete.UseVisualStyleBackColor = True
@@ -169,7 +169,7 @@ Partial Class frmProfiles
         '
         'btnClose
         '
-        Me.btnClose.Location = New System.Drawing.Point(347, 210)
+        Me.btnClose.Location = New System.Drawing.Point(347, 215)
         Me.btnClose.Size = New System.Drawing.Size(75, 23)
         Me.btnClose.Text = "Close"
         Me.btnClose.UseVisualStyleBackColor = True
@@ -182,7 +182,7 @@ Partial Class frmProfiles
         Me.CancelButton = Me.btnClose
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        Me.ClientSize = New System.Drawing.Size(434, 245)
+        Me.ClientSize = New System.Drawing.Size(434, 250)
         Me.Controls.Add(Me.lbProfiles)
         Me.Controls.Add(Me.lblName)
         Me.Controls.Add(Me.txtName)

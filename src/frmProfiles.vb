@@ -48,7 +48,7 @@ Public Class frmProfiles
 
 #Region "Event Handlers"
     Private Sub frmProfiles_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        FillProfiles(Nothing)
+        FillProfiles("")
         If lbProfiles.Items.Count > 0 Then lbProfiles.SelectedIndex = 0
     End Sub
 
@@ -80,7 +80,7 @@ Public Class frmProfiles
     Private Sub btnDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDelete.Click
         If lbProfiles.SelectedIndex < 0 Then Exit Sub
 
-        If main.DelProfile(lbProfiles.Text) Then FillProfiles(Nothing)
+        If main.DelProfile(lbProfiles.Text) Then FillProfiles("")
     End Sub
 
     Private Sub btnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click

@@ -25,9 +25,11 @@ Namespace System.Speech.Synthesis
                 Dim psi As New Global.System.Diagnostics.ProcessStartInfo("espeak-ng", String.Format("-s {0} -a {1} --stdin", 175 + speakRate * 15, speakVolume))
                 psi.UseShellExecute = False
                 psi.RedirectStandardInput = True
+                psi.RedirectStandardError = True
                 Using p As Global.System.Diagnostics.Process = Global.System.Diagnostics.Process.Start(psi)
                     p.StandardInput.WriteLine(text)
                     p.StandardInput.Close()
+                    p.StandardError.ReadToEnd()
                     p.WaitForExit()
                 End Using
             Catch ex As Global.System.Exception

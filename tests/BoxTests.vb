@@ -1,0 +1,196 @@
+Imports System.Collections.Concurrent
+
+''' <summary>
+''' Box, its Monitor, BoxCommand, BoxRequest and ResponseParser against the receiver stand-in, for an
+''' Enigma 1 and an Enigma 2 receiver.
+''' </summary>
+Public Class BoxTests
+    Implements IDisposable
+
+    Private mReceiver As Receiver.Receiver
+    Private mBox As Box
+    Private ReadOnly Signals As New ConcurrentQueue(Of BoxSignal)
+    Private ReadOnly Channels As New ConcurrentQueue(Of Channel)
+    Private ReadOnly Statuses As New ConcurrentQueue(Of BoxStatus)
+    Private ReadOnly Errors As New ConcurrentQueue(Of StatusException)
+
+    Private Sub Connect(ByVal Enigma As Integer)
+        Dim port As Integer
+        mReceiver = StartReceiver(Enigma, port)
+        mBox = Watch(NewBox(Enigma, port))
+    End Sub
+
+    Private Function Watch(ByVal b As Box) As Box
+        AddHandler b.SignalChanged, Sub(s, e) Signals.Enqueue(e.Signal)
+        AddHandler b.CurrentChannelChanged, Sub(s, e) Channels.Enqueue(e.Ch)
+        AddHandler b.StatusChanged, Sub(s, e) Statuses.Enqueue(e.Status)
+        AddHandler b.ExceptionRaised, Sub(s, e) Errors.Enqueue(e.Exception)
+        Return b
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If mBox IsNot Nothing Then mBox.StopMonitor()
+        If mReceiver IsNot Nothing Then mReceiver.Stop()
+    End Sub
+
+    <Fact>
+    Public Sub MonitorPollsUntilCancelled()
+        Connect(2)
+        Dim finished As New ConcurrentQueue(Of Monitor.MonitorFinishedEventArgs)
+        AddHandler mBox.Monitor.MonitorFinished, Sub(s, e) finished.Enqueue(e)
+        mBox.StartMonitor()
+        Assert.True(WaitFor(Function() Signals.Count >= 2 AndAlso mBox.IsMonitoring))
+        mBox.StopMonitor()
+        Assert.True(WaitFor(Function() finished.Count = 1))
+        Assert.Null(finished.Single().Exception)
+        Dim count As Integer = Signals.Count
+        Threading.Thread.Sleep(1500)
+        Assert.Equal(count, Signals.Count)
+        Assert.Empty(Errors)
+    End Sub
+
+    <Theory, InlineData(1), InlineData(2)>
+    Public Sub ConnectSequenceReportsBouquetsChannelAndSignal(ByVal Enigma As Integer)
+        Connect(Enigma)
+        Dim bouquets As ComponentModel.BindingList(Of Bouquet) = Nothing
+        AddHandler mBox.BouquetsReloaded, Sub(s, e) bouquets = e.Bouquets
+        mBox.RefreshCurrentChannel()
+        mBox.ReloadBouquets()
+        mBox.StartMonitor()
+
+        Assert.True(WaitFor(Function() bouquets IsNot Nothing AndAlso Channels.Count > 0 AndAlso Signals.Count > 0))
+        Assert.Equal({"Favourites (TV)", "News"}, bouquets.Select(Function(b) b.Name))
+        Assert.Equal(mReceiver.Bouquets(1).Reference, bouquets(1).Reference)
+        Assert.Equal("Das Erste HD", Channels.Single().Name)
+        Assert.Equal("Das Erste HD", mBox.CurrentChannel.Name)
+        Dim sig As BoxSignal = Signals.First()
+        Assert.Equal(78, sig.SNR)
+        Assert.Equal(12D, sig.dB)
+        Assert.True(sig.Lock)
+        If Enigma = 2 Then
+            Assert.Equal(85, sig.AGC)
+            Assert.Equal(0, sig.BER)
+        End If
+        Assert.Empty(Errors)
+    End Sub
+
+    <Theory, InlineData(1), InlineData(2)>
+    Public Sub BouquetServicesAreListedWithSeparatorsMarked(ByVal Enigma As Integer)
+        Connect(Enigma)
+        Dim bouquets As ComponentModel.BindingList(Of Bouquet) = Nothing
+        Dim loaded As Bouquet = Nothing
+        AddHandler mBox.BouquetsReloaded, Sub(s, e) bouquets = e.Bouquets
+        AddHandler mBox.BouquetServicesReloaded, Sub(s, e) loaded = e.Bq
+        mBox.ReloadBouquets()
+        Assert.True(WaitFor(Function() bouquets IsNot Nothing))
+        mBox.ReloadBouquet(bouquets(0))
+        Assert.True(WaitFor(Function() loaded IsNot Nothing))
+
+        Assert.Equal({"Public", "Das Erste HD", "ZDF HD", "Weak", "Weak Channel"}, loaded.Channels.Select(Function(c) c.Name))
+        Assert.Equal({True, False, False, True, False}, loaded.Channels.Select(Function(c) c.Marker))
+        Assert.Equal(mReceiver.Bouquets(0).Services(2).Reference, loaded.Channels(2).Reference)
+        Assert.Same(loaded.Channels, mBox.Bouquets(0).Channels)
+    End Sub
+
+    <Theory, InlineData(1), InlineData(2)>
+    Public Sub ZapTunesThePickedServiceButNotASeparator(ByVal Enigma As Integer)
+        Connect(Enigma)
+        Dim services As List(Of Receiver.Receiver.Service) = mReceiver.Bouquets(0).Services
+        mBox.ZAP(New Channel(services(0).Name, services(0).Reference) With {.Marker = True})
+        mBox.ZAP(New Channel(services(2).Name, services(2).Reference))
+
+        Assert.True(WaitFor(Function() Channels.Count > 0))
+        Assert.Equal("ZDF HD", mReceiver.Tuned.Name)
+        Assert.Equal("ZDF HD", Channels.Single().Name)
+        Assert.Equal(services(2).Reference, mBox.CurrentChannel.Reference)
+    End Sub
+
+    <Theory, InlineData(1), InlineData(2)>
+    Public Sub ControlCallsChangeTheReceiverAndStatusReportsIt(ByVal Enigma As Integer)
+        Connect(Enigma)
+        mBox.Standby()
+        Assert.True(WaitFor(Function() mReceiver.Standby))
+        mBox.Wakeup()
+        Assert.True(WaitFor(Function() Not mReceiver.Standby))
+        mBox.SetVolume(30)
+        Assert.True(WaitFor(Function() mReceiver.Volume = 30))
+        mBox.VolumeUp()
+        Assert.True(WaitFor(Function() mReceiver.Volume = 35))
+        mBox.VolumeDown()
+        mBox.VolumeDown()
+        Assert.True(WaitFor(Function() mReceiver.Volume = 25))
+        mBox.Mute()
+        Assert.True(WaitFor(Function() mReceiver.Muted))
+
+        mBox.StartMonitor()
+        mBox.RefreshStatus()
+        Assert.True(WaitFor(Function() Statuses.Count > 0))
+        Dim st As BoxStatus = Statuses.First()
+        Assert.Equal(25, st.Volume)
+        Assert.True(st.Mute)
+        Assert.False(st.Standby)
+        Assert.Equal("Das Erste HD", st.Channel)
+        Assert.Empty(Errors)
+    End Sub
+
+    <Theory, InlineData(1), InlineData(2)>
+    Public Sub SignalReadWakesAReceiverInStandby(ByVal Enigma As Integer)
+        Connect(Enigma)
+        mReceiver.Standby = True
+        mBox.StartMonitor()
+        Assert.True(WaitFor(Function() Signals.Count > 0))
+        Assert.False(mReceiver.Standby)
+        Assert.Equal(78, Signals.First().SNR)
+    End Sub
+
+    <Theory, InlineData(1), InlineData(2)>
+    Public Sub MissingReceiverOrAddressEndsInExceptionRaised(ByVal Enigma As Integer)
+        mBox = Watch(NewBox(Enigma, FreePort()))
+        mBox.StartMonitor()
+        Assert.True(WaitFor(Function() Errors.Count = 1))
+        Assert.Equal("Failed to open box request!", Errors.Single().CustomMessage)
+        Assert.False(mBox.IsMonitoring)
+
+        Dim noHost As Box = Watch(New Box With {.Enigma = Enigma})
+        noHost.StartMonitor()
+        Assert.Equal(2, Errors.Count)
+        Assert.Equal("Please specify valid address to connect to!", Errors.Last().CustomMessage)
+    End Sub
+
+    <Fact>
+    Public Sub MainWindowConnectsListsZapsAndDisconnects()
+        Dim port As Integer
+        mReceiver = StartReceiver(2, port)
+        Dim settings As String = IO.Path.Combine(Application.StartupPath, "SignalMeter_Profiles.xml")
+        IO.File.Delete(settings)
+        main.dsProfiles = New ds
+        main.ReadSettings()
+        main.Mute = True
+        main.BeepSignal = False
+        Assert.True(main.AddProfile("Stand-in", "127.0.0.1", "root", "", port, False))
+
+        Dim f As frmSignalMeter = frmSignalMeter.DefInstance
+        f.Show()
+        Try
+            f.cbProfile.SelectedIndex = 1
+            f.btnConnect.PerformClick()
+            Assert.True(WaitFor(Function() f.lbBouquets.Items.Count = 2 AndAlso f.lblCurrentService.Text = "Das Erste HD" AndAlso f.lblSNR.Text = "SNR: 78%"))
+
+            f.lbBouquets.SelectedIndex = 0
+            Assert.True(WaitFor(Function() f.lbServices.Items.Count = 5))
+            Assert.Equal("Das Erste HD", CType(f.lbServices.SelectedItem, Channel).Name)
+            f.lbServices.SelectedIndex = 2
+            Assert.True(WaitFor(Function() mReceiver.Tuned.Name = "ZDF HD" AndAlso f.lblCurrentService.Text = "ZDF HD"))
+
+            f.btnConnect.PerformClick()
+            Assert.Equal("Connect", f.btnConnect.Text)
+            Assert.Equal(0, f.lbBouquets.Items.Count)
+            Assert.Equal(0, f.lbServices.Items.Count)
+            Assert.Equal("", f.lblCurrentService.Text)
+            Assert.Equal("SNR", f.lblSNR.Text)
+        Finally
+            f.Close()
+            f.Dispose()
+        End Try
+    End Sub
+End Class
