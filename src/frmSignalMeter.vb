@@ -22,10 +22,10 @@ Public Class frmSignalMeter
     Private Beeping As Boolean
     Private BeepResult As IAsyncResult
     ''' <summary>
-    ''' Console.Beep blocks for the whole duration, so it is invoked through this delegate's
+    ''' aBeep blocks for the whole duration, so it is invoked through this delegate's
     ''' BeginInvoke to keep the UI responsive.
     ''' </summary>
-    Private delBeep As New BeepDelegate(AddressOf Console.Beep)
+    Private delBeep As New BeepDelegate(AddressOf aBeep)
 
     Public Shared Property DefInstance() As frmSignalMeter
         Get
@@ -70,7 +70,23 @@ Public Class frmSignalMeter
     End Sub
 
     Private Sub aBeep(ByVal frequency As Integer, ByVal duration As Integer)
+        Dim sw As Stopwatch = Stopwatch.StartNew()
         Console.Beep(frequency, duration)
+        ' Mono's Console.Beep returns at once without the tone: there sox's play sounds it, and the
+        ' wait keeps the duration, so the beep chain keeps its pace.
+        If sw.ElapsedMilliseconds < duration Then
+            Try
+                Dim psi As New ProcessStartInfo("play", String.Format(Globalization.CultureInfo.InvariantCulture, "-q -n synth {0} sine {1}", duration / 1000, frequency))
+                psi.UseShellExecute = False
+                psi.RedirectStandardError = True
+                Using p As Process = Process.Start(psi)
+                    p.StandardError.ReadToEnd()
+                    p.WaitForExit()
+                End Using
+            Catch ex As Exception
+            End Try
+            Threading.Thread.Sleep(CInt(Math.Max(0, duration - sw.ElapsedMilliseconds)))
+        End If
     End Sub
     ''' <summary>
     ''' Beeping is set before BeginInvoke so the signal handler does not start a second chain. The
@@ -260,20 +276,31 @@ Public Class frmSignalMeter
 #End Region
 
 #Region "PayPal/Internet subs"
+    ''' <summary>
+    ''' Opens the link in the browser. Mono's shell execute of a URL fails on Linux, so there the link
+    ''' is handed to xdg-open.
+    ''' </summary>
+    Private Sub OpenLink(ByVal url As String)
+        Try
+            System.Diagnostics.Process.Start(url)
+        Catch ex As System.ComponentModel.Win32Exception
+            System.Diagnostics.Process.Start("xdg-open", url)
+        End Try
+    End Sub
     Private Sub PayPal()
         Dim paypal_code As String
         paypal_code = "https://www.paypal.com/cgi-bin/webscr?cmd=_donations&business=donations%40quarorio%2eexample&lc=HR&item_name=Quarorio%2eexample&item_number=Split%20This%20List%20application&currency_code=EUR&bn=PP%2dDonationsBF%3abtn_donateCC_LG%2egif%3aNonHosted"
-        System.Diagnostics.Process.Start(paypal_code)
+        OpenLink(paypal_code)
     End Sub
     Private Sub Facebook()
         Dim fb As String
         fb = "http://www.facebook.com/pages/Quarorio-Developer-Site/100000000000000"
-        System.Diagnostics.Process.Start(fb)
+        OpenLink(fb)
     End Sub
     Private Sub Twitter()
         Dim twt As String
         twt = "http://twitter.com/quarorio"
-        System.Diagnostics.Process.Start(twt)
+        OpenLink(twt)
     End Sub
 #End Region
 
@@ -539,7 +566,7 @@ Public Class frmSignalMeter
         If (lblStatus2.Text = "http://www.quarorio.example") Then
             Dim quarorio_url As String
             quarorio_url = "http://www.quarorio.example"
-            System.Diagnostics.Process.Start(quarorio_url)
+            OpenLink(quarorio_url)
         End If
     End Sub
 

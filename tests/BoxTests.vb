@@ -170,6 +170,7 @@ Public Class BoxTests
         Assert.True(main.AddProfile("Stand-in", "127.0.0.1", "root", "", port, False))
 
         Dim f As frmSignalMeter = frmSignalMeter.DefInstance
+        Dim boxes As New MessageBoxCloser
         f.Show()
         Try
             f.cbProfile.SelectedIndex = 1
@@ -188,7 +189,9 @@ Public Class BoxTests
             Assert.Equal(0, f.lbServices.Items.Count)
             Assert.Equal("", f.lblCurrentService.Text)
             Assert.Equal("SNR", f.lblSNR.Text)
+            Assert.Empty(boxes.Texts)
         Finally
+            boxes.Dispose()
             f.Close()
             f.Dispose()
         End Try

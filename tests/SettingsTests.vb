@@ -2,6 +2,9 @@ Imports Microsoft.Win32
 
 ''' <summary>Settings file, profiles, main.vb's checks, and the licence and profile dialogs.</summary>
 Public Class SettingsTests
+    Implements IDisposable
+
+    Private ReadOnly Boxes As New MessageBoxCloser
     Private ReadOnly SettingsFile As String = IO.Path.Combine(Application.StartupPath, "SignalMeter_Profiles.xml")
 
     Public Sub New()
@@ -9,6 +12,10 @@ Public Class SettingsTests
         IO.File.Delete(SettingsFile)
         main.dsProfiles = New ds
         main.ReadSettings()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Boxes.Dispose()
     End Sub
 
     <Fact>
@@ -59,22 +66,19 @@ Public Class SettingsTests
     <Fact>
     Public Sub BadInputIsRejectedWithMainsMessages()
         Dim results As New List(Of Boolean)
-        Dim messages As List(Of String) = CloseMessageBoxes(
-            Sub()
-                results.Add(main.AddProfile("", "h", "u", "p", 80, False))
-                results.Add(main.AddProfile("A", "", "u", "p", 80, False))
-                results.Add(main.AddProfile("A", "h", "", "p", 80, False))
-                results.Add(main.AddProfile("A", "h", "u", "p", 0, False))
-                results.Add(main.AddProfile("A", "h", "u", "p", 65001, False))
-                results.Add(main.AddProfile("Profile 1", "h", "u", "p", 80, False))
-                results.Add(main.AddProfile("A", "h", "u", "p", 80, False))
-                results.Add(main.SaveProfile("A", "h", "u", "p", 80, False, "Profile 1"))
-                results.Add(main.DelProfile("missing"))
-            End Sub)
+        results.Add(main.AddProfile("", "h", "u", "p", 80, False))
+        results.Add(main.AddProfile("A", "", "u", "p", 80, False))
+        results.Add(main.AddProfile("A", "h", "", "p", 80, False))
+        results.Add(main.AddProfile("A", "h", "u", "p", 0, False))
+        results.Add(main.AddProfile("A", "h", "u", "p", 65001, False))
+        results.Add(main.AddProfile("Profile 1", "h", "u", "p", 80, False))
+        results.Add(main.AddProfile("A", "h", "u", "p", 80, False))
+        results.Add(main.SaveProfile("A", "h", "u", "p", 80, False, "Profile 1"))
+        results.Add(main.DelProfile("missing"))
         Assert.Equal({False, False, False, False, False, False, True, False, False}, results)
         Assert.Equal({"Profile name cannot be empty!", "Hostname cannot be empty!", "Username cannot be empty!",
                       "Port cannot be empty!", "Invalid port value!", "Profile Profile 1 already exists!",
-                      "Profile with name ""A"" already exists!", "Profile missing does not exists! Unable to delete it."}, messages)
+                      "Profile with name ""A"" already exists!", "Profile missing does not exists! Unable to delete it."}, Boxes.Texts)
     End Sub
 
     <Fact>
@@ -100,8 +104,9 @@ Public Class SettingsTests
             Assert.Equal("pw", main.BoxByProfileName("Box 3").Password)
 
             f.txtName.Text = ""
-            Dim messages As List(Of String) = CloseMessageBoxes(Sub() f.btnAdd.PerformClick())
-            Assert.Equal({"Profile name cannot be empty!"}, messages)
+            Assert.Empty(Boxes.Texts)
+            f.btnAdd.PerformClick()
+            Assert.Equal({"Profile name cannot be empty!"}, Boxes.Texts)
 
             f.btnDelete.PerformClick()
             Assert.Equal({"Profile 1"}, f.lbProfiles.Items.Cast(Of String))
@@ -139,6 +144,51 @@ Public Class SettingsTests
             Else
                 Registry.CurrentUser.OpenSubKey(Key, True).DeleteValue("LicenseAgreed", False)
             End If
+        End Try
+    End Sub
+    <Fact>
+    Public Sub SoundTogglesAreSaved()
+        Dim f As frmSignalMeter = frmSignalMeter.DefInstance
+        f.Show()
+        Try
+            f.btnBeepSignal.PerformClick()
+            f.btnMute.PerformClick()
+        Finally
+            f.Close()
+        End Try
+        main.dsProfiles = New ds
+        main.BeepSignal = False
+        main.Mute = False
+        main.ReadSettings()
+        Assert.True(main.BeepSignal)
+        Assert.True(main.Mute)
+    End Sub
+
+    <Fact>
+    Public Sub LinksOpenInTheBrowser()
+        Dim log As String = IO.Path.GetTempFileName()
+        Dim browser As String = log & ".sh"
+        IO.File.WriteAllText(browser, "#!/bin/sh" & vbLf & "echo ""$1"" >> """ & log & """" & vbLf)
+        Process.Start("chmod", "+x """ & browser & """").WaitForExit()
+        Environment.SetEnvironmentVariable("BROWSER", browser)
+        Dim f As frmSignalMeter = frmSignalMeter.DefInstance
+        f.Show()
+        Try
+            f.btnDonate.PerformClick()
+            f.btnFacebook.PerformClick()
+            f.btnTwitter.PerformClick()
+            f.lblStatus2.PerformClick()
+            Assert.True(WaitFor(Function() IO.File.ReadAllLines(log).Length = 4))
+            Dim opened As String() = IO.File.ReadAllLines(log)
+            Assert.Contains(opened, Function(l) l.StartsWith("https://www.paypal.com/cgi-bin/webscr?cmd=_donations"))
+            Assert.Contains("http://www.facebook.com/pages/Quarorio-Developer-Site/100000000000000", opened)
+            Assert.Contains("http://twitter.com/quarorio", opened)
+            Assert.Contains("http://www.quarorio.example", opened)
+        Finally
+            f.Close()
+            Environment.SetEnvironmentVariable("BROWSER", Nothing)
+            IO.File.Delete(browser)
+            IO.File.Delete(log)
         End Try
     End Sub
 End Class

@@ -40,30 +40,35 @@ Friend Module TestSupport
         Return b
     End Function
 
-    ''' <summary>
-    ''' Runs an action that may show main.vb's modal message boxes, closes each one and returns their
-    ''' texts, so that no test waits on a dialog.
-    ''' </summary>
-    Public Function CloseMessageBoxes(ByVal action As Action) As List(Of String)
-        Dim texts As New List(Of String)
-        Dim t As New Windows.Forms.Timer With {.Interval = 50}
-        AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                   If f.GetType.Name = "MessageBoxForm" Then
-                                       texts.Add(CStr(f.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
-                                       f.Close()
-                                   End If
-                               Next
-                           End Sub
-        t.Start()
-        Try
-            action()
-        Finally
-            t.Dispose()
-        End Try
-        Return texts
-    End Function
 End Module
+
+''' <summary>
+''' Closes each of main.vb's modal message boxes that a test on this thread reaches and keeps its
+''' text, so that no test waits on a dialog.
+''' </summary>
+Friend Class MessageBoxCloser
+    Implements IDisposable
+
+    Public ReadOnly Texts As New List(Of String)
+    Private WithEvents mTimer As New Windows.Forms.Timer With {.Interval = 50}
+
+    Public Sub New()
+        mTimer.Start()
+    End Sub
+
+    Private Sub mTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles mTimer.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If f.GetType.Name = "MessageBoxForm" Then
+                Texts.Add(CStr(f.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
+                f.Close()
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        mTimer.Dispose()
+    End Sub
+End Class
 
 ''' <summary>
 ''' Entry of the copy of this exe that the update tests start as the running program:
