@@ -10,7 +10,14 @@ Public Class SettingsTests
     Public Sub New()
         ' Each test starts as a first run: no settings file, an empty DataSet.
         IO.File.Delete(SettingsFile)
+        ReadSettingsAnew()
+    End Sub
+
+    ''' <summary>Reads the settings file as a new start does.</summary>
+    Private Sub ReadSettingsAnew()
         main.dsProfiles = New ds
+        main.Mute = False
+        main.BeepSignal = False
         main.ReadSettings()
     End Sub
 
@@ -29,10 +36,7 @@ Public Class SettingsTests
         main.BeepSignal = True
         main.WriteSettings()
 
-        main.dsProfiles = New ds
-        main.Mute = False
-        main.BeepSignal = False
-        main.ReadSettings()
+        ReadSettingsAnew()
         Assert.True(main.Mute)
         Assert.True(main.BeepSignal)
         Assert.Equal(1, main.SpeakRate)
@@ -53,8 +57,7 @@ Public Class SettingsTests
         b.Name = "Sat renamed"
         b.Password = "other"
         Assert.True(main.SaveProfile(b, "Sat"))
-        main.dsProfiles = New ds
-        main.ReadSettings()
+        ReadSettingsAnew()
         Assert.Equal("other", main.BoxByProfileName("Sat renamed").Password)
         Assert.Null(main.BoxByProfileName("Sat").Name)
 
@@ -156,10 +159,7 @@ Public Class SettingsTests
         Finally
             f.Close()
         End Try
-        main.dsProfiles = New ds
-        main.BeepSignal = False
-        main.Mute = False
-        main.ReadSettings()
+        ReadSettingsAnew()
         Assert.True(main.BeepSignal)
         Assert.True(main.Mute)
     End Sub

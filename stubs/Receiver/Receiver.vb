@@ -7,7 +7,7 @@ Imports System.Net
 Imports System.Security
 
 Module Program
-    ''' <summary>Receiver.exe PORT ENIGMA(1|2) [DATAFILE]; Ctrl+C stops it.</summary>
+    ''' <summary>Receiver.exe PORT ENIGMA(1|2) [DATAFILE]</summary>
     Function Main(ByVal args As String()) As Integer
         If args.Length < 2 OrElse (args(1) <> "1" AndAlso args(1) <> "2") Then
             Console.Error.WriteLine("usage: Receiver.exe PORT 1|2 [DATAFILE]")
@@ -15,15 +15,10 @@ Module Program
         End If
         Dim dataFile As String = If(args.Length > 2, args(2), IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "receiver.txt"))
         Dim r As New Receiver(CInt(args(1)), dataFile)
-        Dim stopped As New Threading.ManualResetEvent(False)
-        AddHandler Console.CancelKeyPress, Sub(s, e)
-                                               e.Cancel = True
-                                               stopped.Set()
-                                           End Sub
         r.Start(CInt(args(0)))
         Console.WriteLine("Enigma {0} receiver stand-in on http://127.0.0.1:{1}/ (Ctrl+C stops it)", args(1), args(0))
-        stopped.WaitOne()
-        r.Stop()
+        ' Serves until the process ends (Ctrl+C); the system then closes the listening socket.
+        Threading.Thread.Sleep(Threading.Timeout.Infinite)
         Return 0
     End Function
 End Module

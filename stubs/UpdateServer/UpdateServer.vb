@@ -5,7 +5,7 @@ Imports System.Net
 Imports System.Net.Sockets
 
 Module Program
-    ''' <summary>UpdateServer.exe PORT VERSION EXEFILE; Ctrl+C stops it.</summary>
+    ''' <summary>UpdateServer.exe PORT VERSION EXEFILE</summary>
     Function Main(ByVal args As String()) As Integer
         If args.Length < 3 Then
             Console.Error.WriteLine("usage: UpdateServer.exe PORT VERSION EXEFILE")
@@ -14,13 +14,8 @@ Module Program
         Dim server As New UpdateServer(args(1), args(2))
         server.Start(CInt(args(0)))
         Console.WriteLine("Update site stand-in on 127.0.0.1:{0}, offering version {1} (Ctrl+C stops it)", args(0), args(1))
-        Dim stopped As New Threading.ManualResetEvent(False)
-        AddHandler Console.CancelKeyPress, Sub(s, e)
-                                               e.Cancel = True
-                                               stopped.Set()
-                                           End Sub
-        stopped.WaitOne()
-        server.Stop()
+        ' Serves until the process ends (Ctrl+C); the system then closes the listening socket.
+        Threading.Thread.Sleep(Threading.Timeout.Infinite)
         Return 0
     End Function
 End Module
