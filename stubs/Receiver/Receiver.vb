@@ -115,10 +115,12 @@ Public Class Receiver
         Next
         Return Nothing
     End Function
-    Private Sub PressKey(ByVal Code As String)
+    ''' <summary>Volume up (115) or down (114); False for any other key.</summary>
+    Private Function PressKey(ByVal Code As String) As Boolean
         If Code = "115" Then Volume = Math.Min(100, Volume + 5)
         If Code = "114" Then Volume = Math.Max(0, Volume - 5)
-    End Sub
+        Return Code = "115" OrElse Code = "114"
+    End Function
 
 #Region "Enigma 2"
     Private Function AnswerE2(ByVal path As String, ByVal query As String) As String
@@ -139,8 +141,7 @@ Public Class Receiver
                 Return Xml("e2volume", "e2result", "True", "e2current", CStr(Volume), "e2ismuted", Muted.ToString)
             Case "web/remotecontrol"
                 Dim code As String = query.Replace("command=", "")
-                PressKey(code)
-                Return Xml("e2remotecontrol", "e2result", (code = "115" OrElse code = "114").ToString, "e2resulttext", "RC command " & code)
+                Return Xml("e2remotecontrol", "e2result", PressKey(code).ToString, "e2resulttext", "RC command " & code)
             Case "web/subservices"
                 Return ServiceList(New Service() {If(Standby, New Service With {.Reference = "N/A", .Name = "N/A"}, Tuned)})
             Case "web/getservices"
@@ -157,16 +158,18 @@ Public Class Receiver
         Return Nothing
     End Function
 
+    Private Const XmlHeader As String = "<?xml version=""1.0"" encoding=""UTF-8""?>" & vbLf
+
     ''' <summary>Root element holding name/value pairs as child elements.</summary>
     Private Function Xml(ByVal root As String, ParamArray pairs As String()) As String
-        Dim sb As New Text.StringBuilder("<?xml version=""1.0"" encoding=""UTF-8""?>" & vbLf & "<" & root & ">" & vbLf)
+        Dim sb As New Text.StringBuilder(XmlHeader & "<" & root & ">" & vbLf)
         For i As Integer = 0 To pairs.Length - 1 Step 2
             sb.AppendFormat("  <{0}>{1}</{0}>" & vbLf, pairs(i), SecurityElement.Escape(pairs(i + 1)))
         Next
         Return sb.Append("</" & root & ">" & vbLf).ToString
     End Function
     Private Function ServiceList(ByVal services As IEnumerable(Of Service)) As String
-        Dim sb As New Text.StringBuilder("<?xml version=""1.0"" encoding=""UTF-8""?>" & vbLf & "<e2servicelist>" & vbLf)
+        Dim sb As New Text.StringBuilder(XmlHeader & "<e2servicelist>" & vbLf)
         For Each s As Service In services
             sb.AppendFormat("  <e2service>" & vbLf & "    <e2servicereference>{0}</e2servicereference>" & vbLf & "    <e2servicename>{1}</e2servicename>" & vbLf & "  </e2service>" & vbLf, SecurityElement.Escape(s.Reference), SecurityElement.Escape(s.Name))
         Next
@@ -209,13 +212,14 @@ Public Class Receiver
             Case "cgi-bin/getServices"
                 Dim ref As String = query.Replace("ref=", "")
                 Dim sb As New Text.StringBuilder
+                Dim bq As Bouquet = FindBouquet(ref)
                 If ref = E1BouquetsRoot Then
                     For Each b As Bouquet In Bouquets
                         sb.Append(b.Reference & ";" & b.Name & vbLf)
                     Next
-                ElseIf FindBouquet(ref) IsNot Nothing Then
+                ElseIf bq IsNot Nothing Then
                     ' A service line has a third field; a separator has only reference and name.
-                    For Each s As Service In FindBouquet(ref).Services
+                    For Each s As Service In bq.Services
                         sb.Append(s.Reference & ";" & s.Name & If(s.Marker, "", ";" & If(s Is Tuned, "selected", "")) & vbLf)
                     Next
                 End If
