@@ -303,7 +303,7 @@ Partial Class frmSignalMeter
         Me.lblAGC.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(238, Byte))
         Me.lblAGC.Location = New System.Drawing.Point(10, 282)
         Me.lblAGC.Name = "lblAGC"
-        Me.lblAGC.Size = New System.Drawing.Size(249, 15)
+        Me.lblAGC.Size = New System.Drawing.Size(249, 16)
         Me.lblAGC.TabIndex = 32
         Me.lblAGC.Text = "SNR"
         Me.lblAGC.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -322,7 +322,7 @@ Partial Class frmSignalMeter
         Me.lblBER.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(238, Byte))
         Me.lblBER.Location = New System.Drawing.Point(10, 230)
         Me.lblBER.Name = "lblBER"
-        Me.lblBER.Size = New System.Drawing.Size(249, 15)
+        Me.lblBER.Size = New System.Drawing.Size(249, 16)
         Me.lblBER.TabIndex = 30
         Me.lblBER.Text = "BER"
         Me.lblBER.TextAlign = System.Drawing.ContentAlignment.MiddleCenter

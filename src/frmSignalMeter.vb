@@ -132,10 +132,11 @@ Public Class frmSignalMeter
 
         ' Clearing DataSource first forces a rebind even when the same list comes back. Binding
         ' selects the first bouquet while LoadingBouquets is still set, so that change only
-        ' relocates the channel.
+        ' relocates the channel. DisplayMember goes first: Mono's ListBox drops that selection when
+        ' it is set after DataSource.
         lbBouquets.DataSource = Nothing
-        lbBouquets.DataSource = mBouquets
         lbBouquets.DisplayMember = "Name"
+        lbBouquets.DataSource = mBouquets
         LoadingBouquets = False
 
         Dim get_bouquet As Bouquet
@@ -188,6 +189,15 @@ Public Class frmSignalMeter
                 Exit For
             End If
         Next
+    End Sub
+
+    ''' <summary>
+    ''' Picks the profile at the form's binding position again after the settings are written. Mono's
+    ''' DropDownList ComboBox drops its selection when AcceptChanges resets the Profiles table, while
+    ''' the binding keeps its position.
+    ''' </summary>
+    Private Sub KeepProfilePick()
+        cbProfile.SelectedIndex = BindingContext(cbProfile.DataSource).Position
     End Sub
 
 #End Region
@@ -558,6 +568,7 @@ Public Class frmSignalMeter
 
     Private Sub btnProfiles_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnProfiles.Click
         frmProfiles.DefInstance.ShowDialog()
+        KeepProfilePick()
         FillComboWithProfiles()
     End Sub
 
@@ -585,6 +596,7 @@ Public Class frmSignalMeter
             btnMute.CheckState = CheckState.Checked
             main.WriteSettings()
         End If
+        KeepProfilePick()
     End Sub
 
     Private Sub btnBeepSignal_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnBeepSignal.Click
@@ -596,6 +608,7 @@ Public Class frmSignalMeter
             btnBeepSignal.CheckState = CheckState.Checked
         End If
         main.WriteSettings()
+        KeepProfilePick()
     End Sub
 
     Private Sub btnDonate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnDonate.Click

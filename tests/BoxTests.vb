@@ -13,6 +13,8 @@ Public Class BoxTests
     Private ReadOnly Channels As New ConcurrentQueue(Of Channel)
     Private ReadOnly Statuses As New ConcurrentQueue(Of BoxStatus)
     Private ReadOnly Errors As New ConcurrentQueue(Of StatusException)
+    Private mWindow As frmSignalMeter
+    Private mBoxes As MessageBoxCloser
 
     Private Sub Connect(ByVal Enigma As Integer)
         Dim port As Integer
@@ -29,6 +31,13 @@ Public Class BoxTests
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        If mWindow IsNot Nothing Then
+            ' Disconnected first, so that no monitor of a failed test runs on into a message box.
+            If mWindow.dream IsNot Nothing Then mWindow.btnConnect.PerformClick()
+            mWindow.Close()
+            mWindow.Dispose()
+            mBoxes.Dispose()
+        End If
         If mBox IsNot Nothing Then mBox.StopMonitor()
         If mReceiver IsNot Nothing Then mReceiver.Stop()
     End Sub
@@ -157,43 +166,78 @@ Public Class BoxTests
         Assert.Equal("Please specify valid address to connect to!", Errors.Last().CustomMessage)
     End Sub
 
-    <Fact>
-    Public Sub MainWindowConnectsListsZapsAndDisconnects()
+    ''' <summary>
+    ''' Starts the Enigma 2 stand-in and, from a first run's settings with a profile for it added as the
+    ''' second, shows the main window with that profile picked. Dispose disconnects and closes it.
+    ''' </summary>
+    Private Function ShowMainWindow() As frmSignalMeter
         Dim port As Integer
         mReceiver = StartReceiver(2, port)
-        Dim settings As String = IO.Path.Combine(Application.StartupPath, "SignalMeter_Profiles.xml")
-        IO.File.Delete(settings)
+        IO.File.Delete(IO.Path.Combine(Application.StartupPath, "SignalMeter_Profiles.xml"))
         main.dsProfiles = New ds
         main.ReadSettings()
-        main.Mute = True
-        main.BeepSignal = False
         Assert.True(main.AddProfile("Stand-in", "127.0.0.1", "root", "", port, False))
+        mBoxes = New MessageBoxCloser
+        mWindow = frmSignalMeter.DefInstance
+        mWindow.Show()
+        mWindow.cbProfile.SelectedIndex = 1
+        Return mWindow
+    End Function
 
-        Dim f As frmSignalMeter = frmSignalMeter.DefInstance
-        Dim boxes As New MessageBoxCloser
-        f.Show()
+    <Fact>
+    Public Sub MainWindowConnectsListsZapsAndDisconnects()
+        Dim f As frmSignalMeter = ShowMainWindow()
+        f.btnMute.PerformClick()
+        f.btnConnect.PerformClick()
+        Assert.True(WaitFor(Function() f.lbBouquets.Items.Count = 2 AndAlso f.lblCurrentService.Text = "Das Erste HD" AndAlso f.lblSNR.Text = "SNR: 78%"))
+        Assert.True(WaitFor(Function() f.lbServices.Items.Count = 5 AndAlso f.lbServices.SelectedIndex = 1))
+        Assert.Equal("Das Erste HD", CType(f.lbServices.SelectedItem, Channel).Name)
+        f.lbServices.SelectedIndex = 2
+        Assert.True(WaitFor(Function() mReceiver.Tuned.Name = "ZDF HD" AndAlso f.lblCurrentService.Text = "ZDF HD"))
+
+        f.btnConnect.PerformClick()
+        Assert.Equal("Connect", f.btnConnect.Text)
+        Assert.Equal(0, f.lbBouquets.Items.Count)
+        Assert.Equal(0, f.lbServices.Items.Count)
+        Assert.Equal("", f.lblCurrentService.Text)
+        Assert.Equal("SNR", f.lblSNR.Text)
+        Assert.Equal("Stand-in", f.cbProfile.Text)
+        Assert.Empty(mBoxes.Texts)
+    End Sub
+
+    <Fact>
+    Public Sub MainWindowSpeaksTheSNRBeepsItInsteadAndMuteSilencesTheVoice()
+        Dim bin As String = IO.Path.Combine(IO.Path.GetTempPath(), "esm2-sound-" & Guid.NewGuid.ToString("N"))
+        Dim spoken As String = IO.Path.Combine(bin, "spoken"), played As String = IO.Path.Combine(bin, "played")
+        IO.Directory.CreateDirectory(bin)
+        WriteScript(IO.Path.Combine(bin, "espeak-ng"), "cat >> """ & spoken & """")
+        WriteScript(IO.Path.Combine(bin, "play"), "echo ""$*"" >> """ & played & """")
+        Dim path As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", bin & ":" & path)
+        Dim readings, seen, said As Integer
+        Dim Lines As Func(Of String, String()) = Function(file) If(IO.File.Exists(file), IO.File.ReadAllLines(file), {})
         Try
-            f.cbProfile.SelectedIndex = 1
+            Dim f As frmSignalMeter = ShowMainWindow()
             f.btnConnect.PerformClick()
-            Assert.True(WaitFor(Function() f.lbBouquets.Items.Count = 2 AndAlso f.lblCurrentService.Text = "Das Erste HD" AndAlso f.lblSNR.Text = "SNR: 78%"))
+            AddHandler f.dream.SignalChanged, Sub(s, e) readings += 1
+            Assert.True(WaitFor(Function() Lines(spoken).Contains("78")))
 
-            f.lbBouquets.SelectedIndex = 0
-            Assert.True(WaitFor(Function() f.lbServices.Items.Count = 5))
-            Assert.Equal("Das Erste HD", CType(f.lbServices.SelectedItem, Channel).Name)
-            f.lbServices.SelectedIndex = 2
-            Assert.True(WaitFor(Function() mReceiver.Tuned.Name = "ZDF HD" AndAlso f.lblCurrentService.Text = "ZDF HD"))
+            ' A reading spoken before the click may still be written: the count is taken one reading on.
+            f.btnMute.PerformClick()
+            seen = readings
+            Assert.True(WaitFor(Function() readings > seen))
+            said = Lines(spoken).Length
+            Assert.True(WaitFor(Function() readings > seen + 2))
+            Assert.Equal(said, Lines(spoken).Length)
 
-            f.btnConnect.PerformClick()
-            Assert.Equal("Connect", f.btnConnect.Text)
-            Assert.Equal(0, f.lbBouquets.Items.Count)
-            Assert.Equal(0, f.lbServices.Items.Count)
-            Assert.Equal("", f.lblCurrentService.Text)
-            Assert.Equal("SNR", f.lblSNR.Text)
-            Assert.Empty(boxes.Texts)
+            f.btnMute.PerformClick()
+            f.btnBeepSignal.PerformClick()
+            seen = readings
+            Assert.True(WaitFor(Function() Lines(played).Contains("-q -n synth 0.5 sine 1648") AndAlso readings > seen + 1))
+            Assert.Equal(said, Lines(spoken).Length)
         Finally
-            boxes.Dispose()
-            f.Close()
-            f.Dispose()
+            Environment.SetEnvironmentVariable("PATH", path)
+            IO.Directory.Delete(bin, True)
         End Try
     End Sub
 End Class

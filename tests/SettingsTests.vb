@@ -168,8 +168,7 @@ Public Class SettingsTests
     Public Sub LinksOpenInTheBrowser()
         Dim log As String = IO.Path.GetTempFileName()
         Dim browser As String = log & ".sh"
-        IO.File.WriteAllText(browser, "#!/bin/sh" & vbLf & "echo ""$1"" >> """ & log & """" & vbLf)
-        Process.Start("chmod", "+x """ & browser & """").WaitForExit()
+        WriteScript(browser, "echo ""$1"" >> """ & log & """")
         Environment.SetEnvironmentVariable("BROWSER", browser)
         Dim f As frmSignalMeter = frmSignalMeter.DefInstance
         f.Show()

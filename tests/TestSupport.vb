@@ -40,6 +40,12 @@ Friend Module TestSupport
         Return b
     End Function
 
+    ''' <summary>Writes an executable shell script with the given body.</summary>
+    Public Sub WriteScript(ByVal Path As String, ByVal Body As String)
+        IO.File.WriteAllText(Path, "#!/bin/sh" & vbLf & Body & vbLf)
+        Process.Start("chmod", "+x """ & Path & """").WaitForExit()
+    End Sub
+
 End Module
 
 ''' <summary>
