@@ -139,7 +139,7 @@ Public Class BoxStatus : Inherits BoxSignal
             Return mVolume
         End Get
         Set(ByVal value As Integer)
-            If mVolume >= 0 AndAlso mVolume <= 100 Then
+            If value >= 0 AndAlso value <= 100 Then
                 mVolume = value
             Else
                 Throw New StatusException(Nothing, "Volume value must be between 0 and 100!")

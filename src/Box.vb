@@ -331,13 +331,21 @@ Public Class Box
     mIsMonitoring = True
   End Sub
   ''' <summary>
-  ''' Until StatusRead has stored a status, signal reads leave mStatus as Nothing. SignalChanged is
-  ''' raised in either case.
+  ''' Until StatusRead has stored a status, signal reads leave mStatus as Nothing. After that each
+  ''' read stores a new status with the new signal figures and the channel, standby, mute and volume
+  ''' of the stored one. SignalChanged is raised in either case.
   ''' </summary>
   Private Sub mMonitor_SignalRead(ByVal sender As Object, ByVal e As Monitor.SignalReadEventArgs) Handles mMonitor.SignalRead
     mSignal = e.Signal
     If Not IsNothing(mStatus) Then
+      Dim old As BoxStatus = mStatus
       mStatus = New BoxStatus()
+      mStatus.Channel = old.Channel
+      mStatus.Reference = old.Reference
+      mStatus.CurrentEvent = old.CurrentEvent
+      mStatus.Standby = old.Standby
+      mStatus.Mute = old.Mute
+      mStatus.Volume = old.Volume
       mStatus.AGC = e.Signal.AGC
       mStatus.BER = e.Signal.BER
       mStatus.dB = e.Signal.dB
@@ -394,14 +402,16 @@ Public Class Box
     Else
       Dim bq As Bouquet = DirectCast(e.Result, Bouquet)
       ' Channels are copied into the instance already held in Bouquets, matched by Reference, so
-      ' anything bound to that list sees them. If no entry matches, nothing is stored, but the
-      ' event is still raised with the loaded bouquet.
-      For Each i As Bouquet In mBouquets
-        If i.Reference = bq.Reference Then
-          i.Channels = bq.Channels
-          Exit For
-        End If
-      Next
+      ' anything bound to that list sees them. If no list is loaded yet or no entry matches,
+      ' nothing is stored, but the event is still raised with the loaded bouquet.
+      If Not IsNothing(mBouquets) Then
+        For Each i As Bouquet In mBouquets
+          If i.Reference = bq.Reference Then
+            i.Channels = bq.Channels
+            Exit For
+          End If
+        Next
+      End If
       InvokeAction(Of Box.BouquetServicesReloadedEventArgs)(AddressOf OnBouquetServicesReloaded, New Box.BouquetServicesReloadedEventArgs(bq))
     End If
   End Sub

@@ -48,7 +48,7 @@ Public Class BoxCommand
     ''' Completion callback for ReadSignalAsync. The Boolean result is dropped here, so callers of
     ''' the Async methods must read the outcome from CommandFinished. EndInvoke is still required to
     ''' complete the asynchronous delegate call, and it rethrows any exception that escaped the
-    ''' synchronous method, such as the one from InitCommand.
+    ''' synchronous method, such as the one from InitCommand; EndFailed reports that one too.
     ''' </summary>
     Private Sub ReadSignalEnded(ByVal result As IAsyncResult)
         ' Attempt to cast the IAsync result to 
@@ -62,7 +62,11 @@ Public Class BoxCommand
             ' Call EndInvoke. This function call blocks until 
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
-            Dim bRet As Boolean = delReadSignal.EndInvoke(result)
+            Try
+                Dim bRet As Boolean = delReadSignal.EndInvoke(result)
+            Catch ex As Exception
+                EndFailed(CommandType.ReadSignal, ex)
+            End Try
         End If
         ' EndInvoke already called. Set reference to nothing.
         ReadSignalResult = Nothing
@@ -85,7 +89,11 @@ Public Class BoxCommand
             ' Call EndInvoke. This function call blocks until 
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
-            Dim bRet As Boolean = delReadStatus.EndInvoke(result)
+            Try
+                Dim bRet As Boolean = delReadStatus.EndInvoke(result)
+            Catch ex As Exception
+                EndFailed(CommandType.ReadStatus, ex)
+            End Try
         End If
         ReadStatusResult = Nothing
     End Sub
@@ -105,7 +113,11 @@ Public Class BoxCommand
             ' Call EndInvoke. This function call blocks until 
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
-            Dim bRet As Boolean = delWakeUp.EndInvoke(result)
+            Try
+                Dim bRet As Boolean = delWakeUp.EndInvoke(result)
+            Catch ex As Exception
+                EndFailed(CommandType.WakeUp, ex)
+            End Try
         End If
         WakeUpResult = Nothing
     End Sub
@@ -125,7 +137,11 @@ Public Class BoxCommand
             ' Call EndInvoke. This function call blocks until 
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
-            Dim bRet As Boolean = delStandby.EndInvoke(result)
+            Try
+                Dim bRet As Boolean = delStandby.EndInvoke(result)
+            Catch ex As Exception
+                EndFailed(CommandType.Standby, ex)
+            End Try
         End If
         StandbyResult = Nothing
     End Sub
@@ -145,7 +161,11 @@ Public Class BoxCommand
             ' Call EndInvoke. This function call blocks until 
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
-            Dim bRet As Boolean = delSetVolume.EndInvoke(result)
+            Try
+                Dim bRet As Boolean = delSetVolume.EndInvoke(result)
+            Catch ex As Exception
+                EndFailed(CommandType.SetVolume, ex)
+            End Try
         End If
         SetVolumeResult = Nothing
     End Sub
@@ -165,7 +185,11 @@ Public Class BoxCommand
             ' Call EndInvoke. This function call blocks until 
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
-            Dim bRet As Boolean = delSetMute.EndInvoke(result)
+            Try
+                Dim bRet As Boolean = delSetMute.EndInvoke(result)
+            Catch ex As Exception
+                EndFailed(CommandType.SetMute, ex)
+            End Try
         End If
         SetMuteResult = Nothing
     End Sub
@@ -185,7 +209,11 @@ Public Class BoxCommand
             ' Call EndInvoke. This function call blocks until 
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
-            Dim bRet As Boolean = delRCCommand.EndInvoke(result)
+            Try
+                Dim bRet As Boolean = delRCCommand.EndInvoke(result)
+            Catch ex As Exception
+                EndFailed(CommandType.RCCommand, ex)
+            End Try
         End If
         RCCommandResult = Nothing
     End Sub
@@ -205,7 +233,11 @@ Public Class BoxCommand
             ' Call EndInvoke. This function call blocks until 
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
-            Dim bRet As Boolean = delGetCurrentService.EndInvoke(result)
+            Try
+                Dim bRet As Boolean = delGetCurrentService.EndInvoke(result)
+            Catch ex As Exception
+                EndFailed(CommandType.CurrentService, ex)
+            End Try
         End If
         GetCurrentServiceResult = Nothing
     End Sub
@@ -225,7 +257,11 @@ Public Class BoxCommand
             ' Call EndInvoke. This function call blocks until 
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
-            Dim bRet As Boolean = delGetFavoriteTVBouquets.EndInvoke(result)
+            Try
+                Dim bRet As Boolean = delGetFavoriteTVBouquets.EndInvoke(result)
+            Catch ex As Exception
+                EndFailed(CommandType.GetFavoriteTVBouquets, ex)
+            End Try
         End If
         GetFavoriteTVBouquetsResult = Nothing
     End Sub
@@ -245,7 +281,11 @@ Public Class BoxCommand
             ' Call EndInvoke. This function call blocks until 
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
-            Dim bRet As Boolean = delGetBouquetServices.EndInvoke(result)
+            Try
+                Dim bRet As Boolean = delGetBouquetServices.EndInvoke(result)
+            Catch ex As Exception
+                EndFailed(CommandType.GetBouquetServices, ex)
+            End Try
         End If
         GetBouquetServicesResult = Nothing
     End Sub
@@ -265,7 +305,11 @@ Public Class BoxCommand
             ' Call EndInvoke. This function call blocks until 
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
-            Dim bRet As Boolean = delZAP.EndInvoke(result)
+            Try
+                Dim bRet As Boolean = delZAP.EndInvoke(result)
+            Catch ex As Exception
+                EndFailed(CommandType.ZAP, ex)
+            End Try
         End If
         ZAPResult = Nothing
     End Sub
@@ -717,6 +761,15 @@ Public Class BoxCommand
         mRequest.TimeOut = mTimeOut
         Return True
     End Function
+    ''' <summary>
+    ''' Reports an exception that a background run let out as a failed CommandFinished of the command
+    ''' asked for. The thread-pool callback that ends the run has no caller to throw it to.
+    ''' </summary>
+    Private Sub EndFailed(ByVal ct As CommandType, ByVal ex As Exception)
+        Dim sex As StatusException = TryCast(ex, StatusException)
+        If IsNothing(sex) Then sex = New StatusException(ex, "Box command failed!")
+        main.InvokeAction(Of CommandFinishedEventArgs)(AddressOf OnCommandFinished, New CommandFinishedEventArgs(ct, Nothing, sex, mBox, False))
+    End Sub
     Private Function EndCommand() As Boolean
         Return True
     End Function
@@ -884,12 +937,13 @@ Public Class BoxCommand
     Private Function mReadE2Signal(ByRef Signal As BoxSignal) As Boolean
         If Not mRequest.Open("web/signal") Then Return False
         If Not ResponseParser.ParseE2Signal(mRequest.Result, Signal) Then Return False
-        ' An SNR of -1 causes a wake-up and a new read. There is no retry counter, so this repeats
-        ' until the parser returns another SNR or a request fails.
+        ' An SNR of -1 causes a wake-up and one new read, whose answer stands even when it is -1
+        ' again, as it is from an awake box without signal.
         If Signal.SNR = -1 Then ' Wake up box and retry
             If Not mWakeUpE2() Then Return False
             Signal = New BoxSignal
-            Return mReadE2Signal(Signal)
+            If Not mRequest.Open("web/signal") Then Return False
+            Return ResponseParser.ParseE2Signal(mRequest.Result, Signal)
         End If
         Return True
     End Function
@@ -992,12 +1046,13 @@ Public Class BoxCommand
     Private Function mGetE2CurrentService(ByRef Ch As Channel) As Boolean
         If Not mRequest.Open("web/subservices") Then Return False
         If Not ResponseParser.ParseE2CurrentService(mRequest.Result, Ch) Then Return False
-        ' "N/A" is taken to mean the box is in standby. The method wakes it and calls itself again
-        ' with no retry limit, until a request fails or a real name comes back.
+        ' "N/A" is taken to mean the box is in standby. The method wakes it and reads once more; that
+        ' answer stands even when it is "N/A" again, as it is from an awake box playing no service.
         If Ch.Name = "N/A" Then
             ' Box is in standby. Wake up and try again
             If Not mWakeUpE2() Then Return False
-            Return mGetE2CurrentService(Ch)
+            If Not mRequest.Open("web/subservices") Then Return False
+            Return ResponseParser.ParseE2CurrentService(mRequest.Result, Ch)
         End If
         Return True
     End Function

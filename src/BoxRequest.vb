@@ -156,25 +156,26 @@ Public Class BoxRequest
     ''' <summary>Performs an open HTTP request on the box by requesting the URI.</summary>
     ''' <param name="Link">The URI that should be requested (HTTP or HTTPS).</param>
     Public Function Open(ByVal Link As String) As Boolean
-        ' The previous results are cleared before validation, so a failed call never leaves the
-        ' values of the last successful request behind.
-        mException = Nothing
-        mStatusCode = Nothing
-        mResult = Nothing
-        mURL = Nothing
-        'result and mStatusCode are Nothing until the request is successful. Same for Exception.
-
-        Try
-            ' Validation failures return False before the lock is taken, so neither Started nor
-            ' Finished is raised for them.
-            If IsNothing(mBox) Then Throw New StatusException(Nothing, "Unable to open request on empty box!")
-            If IsNothing(Link) OrElse Link.Length = 0 Then Throw New StatusException(Nothing, "Invalid box request URL!")
-        Catch ex As StatusException
-            mException = ex
-            Return False
-        End Try
-
         SyncLock ThreadLock
+            ' The previous results are cleared before validation, under the lock so that a call made
+            ' meanwhile waits and clears nothing of a running request, and a failed call never leaves
+            ' the values of the last successful request behind.
+            mException = Nothing
+            mStatusCode = Nothing
+            mResult = Nothing
+            mURL = Nothing
+            'result and mStatusCode are Nothing until the request is successful. Same for Exception.
+
+            Try
+                ' Validation failures return False before Started, so neither Started nor Finished is
+                ' raised for them.
+                If IsNothing(mBox) Then Throw New StatusException(Nothing, "Unable to open request on empty box!")
+                If IsNothing(Link) OrElse Link.Length = 0 Then Throw New StatusException(Nothing, "Invalid box request URL!")
+            Catch ex As StatusException
+                mException = ex
+                Return False
+            End Try
+
             ' Started carries the link as passed in. Finished carries mURL, the expanded link with
             ' scheme, host and port.
             InvokeAction(Of BoxRequestStartedEventArgs)(AddressOf OnBoxRequestStarted, New BoxRequestStartedEventArgs(Link))
@@ -220,19 +221,19 @@ Public Class BoxRequest
     End Sub
 
     Private Function MakeWebRequest(ByVal Link As String) As Boolean
-        ' A full URL is rejected unless the box host appears somewhere in it, ignoring case.
+        ' A full URL is rejected unless its host is the box host, ignoring case.
         If Link.ToLower.IndexOf("://") > -1 Then 'Check if a URL is already loaded, and in that case, verify it's this Box' host name (or IP address).
-            If Link.ToLower.IndexOf(mBox.Host.ToLower) = -1 Then Throw New StatusException(Nothing, "Invalid box request host in URL!")
+            If String.Compare(New Uri(Link).Host, mBox.Host, True) <> 0 Then Throw New StatusException(Nothing, "Invalid box request host in URL!")
         End If
 
         If Link.IndexOf("://") = -1 Then 'Check if we got HTTP present in this URL already, and in that case leave the rest alone.
             Link = Link.TrimStart("/"c)
-            If Link.ToLower.IndexOf(mBox.Host.ToLower) = -1 Then Link = String.Format("{0}/{1}", mBox.Host, Link)
+            If Not Link.ToLower.StartsWith(mBox.Host.ToLower & "/") Then Link = String.Format("{0}/{1}", mBox.Host, Link)
             Link = "http://" & Link
         End If
         If mBox.Port <> 80 Then 'Honor a custom port
             If Link.ToLower.IndexOf(String.Format("{0}:{1}", mBox.Host.ToLower, mBox.Port)) = -1 Then 'Port is not yet in the URL.
-                Dim index As Integer = Link.IndexOf(mBox.Host.ToLower) + mBox.Host.Length
+                Dim index As Integer = Link.ToLower.IndexOf(mBox.Host.ToLower) + mBox.Host.Length
                 Link = Link.Substring(0, index) & ":" & CType(mBox.Port, String) & Link.Substring(index)
             End If
         End If
@@ -279,11 +280,11 @@ Public Class BoxRequest
         Dim Encoding As System.Text.Encoding = System.Text.Encoding.UTF8
         Dim sr As New IO.StreamReader(mHttpWebResponse.GetResponseStream, Encoding)
         Dim result As String = sr.ReadToEnd
+        mStatusCode = mHttpWebResponse.StatusCode
         sr.Close()
         sr.Dispose()
         mHttpWebResponse.Close()
 
-        mStatusCode = mHttpWebResponse.StatusCode
         mResult = result
 
         Return True

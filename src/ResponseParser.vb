@@ -20,10 +20,10 @@ Module ResponseParser
         For i As Integer = 0 To xml.Length - 1
             c = xml(i)
 
-            ' AscW gives one UTF-16 code unit, so both halves of a surrogate pair (&HD800 to
-            ' &HDFFF) fail the test and are dropped. Characters above &HFFFF are therefore
-            ' removed, and the &H10000 branch is never reached from here.
-            If IsLegalXmlChar(AscW(c)) Then
+            ' AscW gives one UTF-16 code unit, so the halves of a surrogate pair (&HD800 to
+            ' &HDFFF) fail the test; a whole pair is one character above &HFFFF and is kept, while
+            ' a lone half is dropped.
+            If IsLegalXmlChar(AscW(c)) OrElse Char.IsSurrogatePair(xml, i) OrElse (i > 0 AndAlso Char.IsSurrogatePair(xml, i - 1)) Then
                 'Only append if Char is legal in XML
                 buffer.Append(c)
             End If

@@ -90,9 +90,14 @@ Public Class frmSignalMeter
     End Sub
     ''' <summary>
     ''' Beeping is set before BeginInvoke so the signal handler does not start a second chain. The
-    ''' delegate is passed as AsyncState so BeepEnded can end the same call.
+    ''' delegate is passed as AsyncState so BeepEnded can end the same call. Mute silences the beeps
+    ''' too: a muted call ends the chain, and the next reading after unmuting starts it again.
     ''' </summary>
     Public Sub BeepAsync(ByVal frequency As Integer, ByVal duration As Integer)
+        If main.Mute Then
+            Beeping = False
+            Exit Sub
+        End If
         Beeping = True
 
         Dim callback As AsyncCallback = AddressOf BeepEnded
@@ -184,7 +189,7 @@ Public Class frmSignalMeter
         cbProfile.DataSource = main.dsProfiles.Tables("Profiles")
         cbProfile.DisplayMember = "Name"
         For i As Integer = 0 To cbProfile.Items.Count - 1
-            If (cbProfile.Items(i).ToString = SavedProfileName) Then
+            If (cbProfile.GetItemText(cbProfile.Items(i)) = SavedProfileName) Then
                 cbProfile.SelectedIndex = i
                 Exit For
             End If
@@ -344,7 +349,8 @@ Public Class frmSignalMeter
 
         ' Compares the new reading with the state still shown from the previous one. This must run
         ' before the bars and checkboxes are updated below. A change in lock state, or in SNR
-        ' crossing zero, gives a long beep and re-reads the current channel.
+        ' crossing zero, re-reads the current channel and gives a long beep, unless a beep chain is
+        ' already running: that beep would start a second chain beside it.
         Dim troba_refrejsati_picture As Boolean = True
         If dream.Enigma = 1 Then
             If e.Signal.Lock = ceLock.Checked Then
@@ -359,7 +365,7 @@ Public Class frmSignalMeter
 
         End If
         If troba_refrejsati_picture Then
-            BeepAsync(600, 1000)
+            If Not Beeping Then BeepAsync(600, 1000)
             dream.RefreshCurrentChannel()
         End If
 
@@ -530,12 +536,13 @@ Public Class frmSignalMeter
             Dim text As String = ch.Name
             ' Marker rows are drawn white on black, and the highlight colour replaces that when
             ' selected.
-            e.Graphics.FillRectangle(New SolidBrush(If(selected, Color.FromKnownColor(KnownColor.Highlight), If(ch.Marker = True, Color.Black, Color.White))), e.Bounds)
+            ' The stock brushes are shared and need no disposing.
+            e.Graphics.FillRectangle(If(selected, SystemBrushes.Highlight, If(ch.Marker = True, Brushes.Black, Brushes.White)), e.Bounds)
 
             If (ch.Marker = True) Then
-                e.Graphics.DrawString(text, e.Font, New SolidBrush(Color.White), lbServices.GetItemRectangle(index).Location)
+                e.Graphics.DrawString(text, e.Font, Brushes.White, lbServices.GetItemRectangle(index).Location)
             Else
-                e.Graphics.DrawString(text, e.Font, If(selected, New SolidBrush(Color.White), New SolidBrush(Color.Black)), lbServices.GetItemRectangle(index).Location)
+                e.Graphics.DrawString(text, e.Font, If(selected, Brushes.White, Brushes.Black), lbServices.GetItemRectangle(index).Location)
             End If
         End If
         e.DrawFocusRectangle()

@@ -473,7 +473,7 @@ Module main
             sw.Write(FileContent)
             Return True
         Catch ex As Exception
-            If Not Quiet Then Greska("Writing file " & FullName & " failed!" & Chr(13) & Chr(10) & ex.Message, Quiet)
+            If Not Quiet Then Greska("Writing file " & FullName & " failed!" & Chr(13) & Chr(10) & ex.Message)
         Finally
             Try
                 sw.Close()
@@ -491,7 +491,7 @@ Module main
     End Sub
 
     Private Function fncCheckNewVersion() As Boolean
-        Dim VerzijaAplikacije As Integer = Application.ProductVersion.Replace(".", "")
+        Dim VerzijaAplikacije As New Version(Application.ProductVersion)
 
         If IO.File.Exists(Application.ExecutablePath & ".bak") Then
             Try
@@ -523,7 +523,8 @@ Module main
 
                 Dim node As System.Xml.XmlNodeList = doc.GetElementsByTagName("Version")
 
-                If (CInt(node(0).InnerText.Replace(".", "").Replace(",", "").Trim) > VerzijaAplikacije) = "true" Then
+                ' Compared part by part, so 2.0.0.10 is newer than 2.0.0.9.
+                If (New Version(node(0).InnerText.Replace(",", ".").Trim) > VerzijaAplikacije) = "true" Then
                     Return True
                 Else
                     Return False
@@ -578,7 +579,8 @@ Module main
             Dim req As System.Net.HttpWebRequest = System.Net.HttpWebRequest.Create(VersionExeURL)
             Dim webResponse As System.Net.HttpWebResponse = req.GetResponse()
             Dim stream = webResponse.GetResponseStream()
-            Dim data As Byte() = New Byte(CInt(webResponse.ContentLength)) {}
+            ' A body of unknown length (chunked) is read into a buffer that doubles as it fills.
+            Dim data As Byte() = New Byte(If(webResponse.ContentLength < 0, 65535, CInt(webResponse.ContentLength))) {}
             Dim length As Integer = data.Length
             Dim i As Integer = 0
 
@@ -589,7 +591,13 @@ Module main
                 End If
                 i += m
                 length -= m
+                If length = 0 And webResponse.ContentLength < 0 Then
+                    ReDim Preserve data(data.Length * 2 - 1)
+                    length = data.Length - i
+                End If
             End While
+            ' A download cut short of its announced length is not installed.
+            If webResponse.ContentLength >= 0 And i <> webResponse.ContentLength Then Throw New IO.EndOfStreamException()
 
             Try
                 Dim fStream As IO.FileStream = New System.IO.FileStream(Application.ExecutablePath & ".new", IO.FileMode.Create, IO.FileAccess.Write)

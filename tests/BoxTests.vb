@@ -90,6 +90,11 @@ Public Class BoxTests
         Dim loaded As Bouquet = Nothing
         AddHandler mBox.BouquetsReloaded, Sub(s, e) bouquets = e.Bouquets
         AddHandler mBox.BouquetServicesReloaded, Sub(s, e) loaded = e.Bq
+        ' A bouquet asked for before any list is loaded is reported all the same.
+        mBox.ReloadBouquet(New Bouquet With {.Reference = mReceiver.Bouquets(1).Reference})
+        Assert.True(WaitFor(Function() loaded IsNot Nothing))
+        Assert.Equal(mReceiver.Bouquets(1).Services.Count, loaded.Channels.Count)
+        loaded = Nothing
         mBox.ReloadBouquets()
         Assert.True(WaitFor(Function() bouquets IsNot Nothing))
         mBox.ReloadBouquet(bouquets(0))
@@ -139,7 +144,16 @@ Public Class BoxTests
         Assert.True(st.Mute)
         Assert.False(st.Standby)
         Assert.Equal("Das Erste HD", st.Channel)
+        ' The signal reads that follow keep the rest of the status.
+        Dim count As Integer = Signals.Count
+        Assert.True(WaitFor(Function() Signals.Count > count))
+        Assert.Equal("Das Erste HD", mBox.Status.Channel)
+        Assert.Equal(25, mBox.Status.Volume)
         Assert.Empty(Errors)
+
+        Assert.Throws(Of StatusException)(Sub() st.Volume = 101)
+        st.Volume = 40
+        Assert.Equal(40, st.Volume)
     End Sub
 
     <Theory, InlineData(1), InlineData(2)>
@@ -150,6 +164,48 @@ Public Class BoxTests
         Assert.True(WaitFor(Function() Signals.Count > 0))
         Assert.False(mReceiver.Standby)
         Assert.Equal(78, Signals.First().SNR)
+    End Sub
+
+    <Fact>
+    Public Sub AnAwakeReceiverWithoutSignalOrServiceIsReportedSo()
+        Connect(2)
+        ' Playing a recording: no service and no signal figures, though not in standby.
+        mReceiver.Tuned = New Receiver.Receiver.Service With {.Name = "N/A", .Reference = "N/A"}
+        mBox.RefreshCurrentChannel()
+        mBox.StartMonitor()
+        Assert.True(WaitFor(Function() Channels.Count > 0 AndAlso Signals.Count > 1))
+        Assert.Equal("N/A", Channels.Single().Name)
+        Assert.Equal(-1, Signals.Last().SNR)
+        Assert.False(mReceiver.Standby)
+        Assert.Empty(Errors)
+    End Sub
+
+    <Fact>
+    Public Sub RequestsGoToTheBoxHostAndPortOnly()
+        Connect(2)
+        Dim req As New BoxRequest(mBox)
+        Assert.True(req.Open("http://127.0.0.1:" & mBox.Port & "/web/powerstate"))
+        Assert.Contains("<e2instandby>false</e2instandby>", req.Result)
+        Assert.False(req.Open("http://localhost:" & mBox.Port & "/web/powerstate?box=127.0.0.1"))
+        Assert.Equal("Invalid box request host in URL!", req.Exception.CustomMessage)
+
+        mBox.Host = "LocalHost"
+        req.Open("web/powerstate")
+        Assert.Equal("http://LocalHost:" & mBox.Port & "/web/powerstate", req.URL)
+    End Sub
+
+    <Fact>
+    Public Sub AnAsyncCommandOfAnotherTypeFinishesAsFailed()
+        Connect(2)
+        Dim cmd As New BoxCommand(mBox)
+        Assert.True(cmd.ReadSignal())
+        Dim finished As New ConcurrentQueue(Of BoxCommand.CommandFinishedEventArgs)
+        AddHandler cmd.CommandFinished, Sub(s, e) finished.Enqueue(e)
+        cmd.GetCurrentServiceAsync()
+        Assert.True(WaitFor(Function() finished.Count = 1))
+        Assert.False(finished.Single().Success)
+        Assert.Equal(BoxCommand.CommandType.CurrentService, finished.Single().Command)
+        Assert.Equal("Unable to change command type!", finished.Single().Exception.CustomMessage)
     End Sub
 
     <Theory, InlineData(1), InlineData(2)>
@@ -167,16 +223,16 @@ Public Class BoxTests
     End Sub
 
     ''' <summary>
-    ''' Starts the Enigma 2 stand-in and, from a first run's settings with a profile for it added as the
+    ''' Starts the receiver stand-in and, from a first run's settings with a profile for it added as the
     ''' second, shows the main window with that profile picked. Dispose disconnects and closes it.
     ''' </summary>
-    Private Function ShowMainWindow() As frmSignalMeter
+    Private Function ShowMainWindow(ByVal Enigma As Integer) As frmSignalMeter
         Dim port As Integer
-        mReceiver = StartReceiver(2, port)
+        mReceiver = StartReceiver(Enigma, port)
         IO.File.Delete(IO.Path.Combine(Application.StartupPath, "SignalMeter_Profiles.xml"))
         main.dsProfiles = New ds
         main.ReadSettings()
-        Assert.True(main.AddProfile("Stand-in", "127.0.0.1", "root", "", port, False))
+        Assert.True(main.AddProfile("Stand-in", "127.0.0.1", "root", "", port, Enigma = 1))
         mBoxes = New MessageBoxCloser
         mWindow = frmSignalMeter.DefInstance
         mWindow.Show()
@@ -186,7 +242,7 @@ Public Class BoxTests
 
     <Fact>
     Public Sub MainWindowConnectsListsZapsAndDisconnects()
-        Dim f As frmSignalMeter = ShowMainWindow()
+        Dim f As frmSignalMeter = ShowMainWindow(2)
         f.btnMute.PerformClick()
         f.btnConnect.PerformClick()
         Assert.True(WaitFor(Function() f.lbBouquets.Items.Count = 2 AndAlso f.lblCurrentService.Text = "Das Erste HD" AndAlso f.lblSNR.Text = "SNR: 78%"))
@@ -206,7 +262,7 @@ Public Class BoxTests
     End Sub
 
     <Fact>
-    Public Sub MainWindowSpeaksTheSNRBeepsItInsteadAndMuteSilencesTheVoice()
+    Public Sub MainWindowSpeaksTheSNRBeepsItInsteadAndMuteSilencesBoth()
         Dim bin As String = IO.Path.Combine(IO.Path.GetTempPath(), "esm2-sound-" & Guid.NewGuid.ToString("N"))
         Dim spoken As String = IO.Path.Combine(bin, "spoken"), played As String = IO.Path.Combine(bin, "played")
         IO.Directory.CreateDirectory(bin)
@@ -217,24 +273,40 @@ Public Class BoxTests
         Dim readings, seen, said As Integer
         Dim Lines As Func(Of String, String()) = Function(file) If(IO.File.Exists(file), IO.File.ReadAllLines(file), {})
         Try
-            Dim f As frmSignalMeter = ShowMainWindow()
+            Dim f As frmSignalMeter = ShowMainWindow(1)
             f.btnConnect.PerformClick()
             AddHandler f.dream.SignalChanged, Sub(s, e) readings += 1
             Assert.True(WaitFor(Function() Lines(spoken).Contains("78")))
 
-            ' A reading spoken before the click may still be written: the count is taken one reading on.
-            f.btnMute.PerformClick()
-            seen = readings
-            Assert.True(WaitFor(Function() readings > seen))
-            said = Lines(spoken).Length
-            Assert.True(WaitFor(Function() readings > seen + 2))
-            Assert.Equal(said, Lines(spoken).Length)
+            ' Clicks Mute and returns the lines of the log, which then stays as it is over the next
+            ' readings. A sound made before the click may still be written: the count is taken one
+            ' reading on.
+            Dim MuteHolds As Func(Of String, Integer) =
+                Function(log)
+                    f.btnMute.PerformClick()
+                    seen = readings
+                    Assert.True(WaitFor(Function() readings > seen))
+                    Dim count As Integer = Lines(log).Length
+                    Assert.True(WaitFor(Function() readings > seen + 2))
+                    Assert.Equal(count, Lines(log).Length)
+                    Return count
+                End Function
+            said = MuteHolds(spoken)
 
             f.btnMute.PerformClick()
             f.btnBeepSignal.PerformClick()
             seen = readings
             Assert.True(WaitFor(Function() Lines(played).Contains("-q -n synth 0.5 sine 1648") AndAlso readings > seen + 1))
             Assert.Equal(said, Lines(spoken).Length)
+
+            ' A lock lost while the beeps run starts no second chain beside them: one beep each 0.5 s.
+            Dim beeps As Integer = Lines(played).Length
+            Dim sw As Stopwatch = Stopwatch.StartNew()
+            mReceiver.Tuned.Lock = False
+            seen = readings
+            Assert.True(WaitFor(Function() readings > seen + 3))
+            Assert.InRange(Lines(played).Length - beeps, 1, CInt(sw.ElapsedMilliseconds \ 500) + 1)
+            MuteHolds(played)
         Finally
             Environment.SetEnvironmentVariable("PATH", path)
             IO.Directory.Delete(bin, True)

@@ -79,11 +79,14 @@ End Class
 ''' <summary>
 ''' Entry of the copy of this exe that the update tests start as the running program:
 ''' "check" or "update" calls main's fncCheckNewVersion or fncUpdateVersion and prints the result.
+''' Its error boxes are closed.
 ''' </summary>
 Friend Class UpdateProbe
     Shared Function Main(ByVal args As String()) As Integer
         Dim name As String = If(args(0) = "check", "fncCheckNewVersion", "fncUpdateVersion")
-        Console.Write(GetType(ESM2.main).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing))
+        Using New MessageBoxCloser
+            Console.Write(GetType(ESM2.main).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing))
+        End Using
         Return 0
     End Function
 End Class

@@ -126,9 +126,11 @@ Public Class Receiver
     Private Function AnswerE2(ByVal path As String, ByVal query As String) As String
         Select Case path
             Case "web/signal"
-                Dim snr As String = If(Standby, "N/A", Tuned.SNR & " %")
-                Dim db As String = If(Standby, "N/A", Tuned.dB & " dB")
-                Return Xml("e2frontendstatus", "e2snrdb", db, "e2snr", snr, "e2ber", If(Standby, "N/A", CStr(Tuned.BER)), "e2acg", If(Standby, "N/A", Tuned.AGC & " %"))
+                ' In standby, or playing no service (a tuned entry without figures), there is no signal.
+                Dim na As Boolean = Standby OrElse Tuned.dB Is Nothing
+                Dim snr As String = If(na, "N/A", Tuned.SNR & " %")
+                Dim db As String = If(na, "N/A", Tuned.dB & " dB")
+                Return Xml("e2frontendstatus", "e2snrdb", db, "e2snr", snr, "e2ber", If(na, "N/A", CStr(Tuned.BER)), "e2acg", If(na, "N/A", Tuned.AGC & " %"))
             Case "web/powerstate"
                 If query = "newstate=0" Then Standby = Not Standby
                 Return Xml("e2powerstate", "e2instandby", Standby.ToString.ToLower)
