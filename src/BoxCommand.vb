@@ -766,9 +766,9 @@ Public Class BoxCommand
     ''' asked for. The thread-pool callback that ends the run has no caller to throw it to.
     ''' </summary>
     Private Sub EndFailed(ByVal ct As CommandType, ByVal ex As Exception)
-        Dim sex As StatusException = TryCast(ex, StatusException)
-        If IsNothing(sex) Then sex = New StatusException(ex, "Box command failed!")
-        main.InvokeAction(Of CommandFinishedEventArgs)(AddressOf OnCommandFinished, New CommandFinishedEventArgs(ct, Nothing, sex, mBox, False))
+        Dim failure As StatusException = TryCast(ex, StatusException)
+        If IsNothing(failure) Then failure = New StatusException(ex, "Box command failed!")
+        main.InvokeAction(Of CommandFinishedEventArgs)(AddressOf OnCommandFinished, New CommandFinishedEventArgs(ct, Nothing, failure, mBox, False))
     End Sub
     Private Function EndCommand() As Boolean
         Return True
