@@ -63,7 +63,7 @@ Public Class BoxCommand
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
             Try
-                Dim bRet As Boolean = delReadSignal.EndInvoke(result)
+                delReadSignal.EndInvoke(result)
             Catch ex As Exception
                 EndFailed(CommandType.ReadSignal, ex)
             End Try
@@ -90,7 +90,7 @@ Public Class BoxCommand
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
             Try
-                Dim bRet As Boolean = delReadStatus.EndInvoke(result)
+                delReadStatus.EndInvoke(result)
             Catch ex As Exception
                 EndFailed(CommandType.ReadStatus, ex)
             End Try
@@ -114,7 +114,7 @@ Public Class BoxCommand
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
             Try
-                Dim bRet As Boolean = delWakeUp.EndInvoke(result)
+                delWakeUp.EndInvoke(result)
             Catch ex As Exception
                 EndFailed(CommandType.WakeUp, ex)
             End Try
@@ -138,7 +138,7 @@ Public Class BoxCommand
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
             Try
-                Dim bRet As Boolean = delStandby.EndInvoke(result)
+                delStandby.EndInvoke(result)
             Catch ex As Exception
                 EndFailed(CommandType.Standby, ex)
             End Try
@@ -162,7 +162,7 @@ Public Class BoxCommand
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
             Try
-                Dim bRet As Boolean = delSetVolume.EndInvoke(result)
+                delSetVolume.EndInvoke(result)
             Catch ex As Exception
                 EndFailed(CommandType.SetVolume, ex)
             End Try
@@ -186,7 +186,7 @@ Public Class BoxCommand
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
             Try
-                Dim bRet As Boolean = delSetMute.EndInvoke(result)
+                delSetMute.EndInvoke(result)
             Catch ex As Exception
                 EndFailed(CommandType.SetMute, ex)
             End Try
@@ -210,7 +210,7 @@ Public Class BoxCommand
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
             Try
-                Dim bRet As Boolean = delRCCommand.EndInvoke(result)
+                delRCCommand.EndInvoke(result)
             Catch ex As Exception
                 EndFailed(CommandType.RCCommand, ex)
             End Try
@@ -234,7 +234,7 @@ Public Class BoxCommand
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
             Try
-                Dim bRet As Boolean = delGetCurrentService.EndInvoke(result)
+                delGetCurrentService.EndInvoke(result)
             Catch ex As Exception
                 EndFailed(CommandType.CurrentService, ex)
             End Try
@@ -258,7 +258,7 @@ Public Class BoxCommand
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
             Try
-                Dim bRet As Boolean = delGetFavoriteTVBouquets.EndInvoke(result)
+                delGetFavoriteTVBouquets.EndInvoke(result)
             Catch ex As Exception
                 EndFailed(CommandType.GetFavoriteTVBouquets, ex)
             End Try
@@ -282,7 +282,7 @@ Public Class BoxCommand
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
             Try
-                Dim bRet As Boolean = delGetBouquetServices.EndInvoke(result)
+                delGetBouquetServices.EndInvoke(result)
             Catch ex As Exception
                 EndFailed(CommandType.GetBouquetServices, ex)
             End Try
@@ -306,7 +306,7 @@ Public Class BoxCommand
             ' the results are available. Since this is being handled in the
             ' async callback method EndInvoke will not block
             Try
-                Dim bRet As Boolean = delZAP.EndInvoke(result)
+                delZAP.EndInvoke(result)
             Catch ex As Exception
                 EndFailed(CommandType.ZAP, ex)
             End Try
@@ -476,7 +476,7 @@ Public Class BoxCommand
             Dim bRet As Boolean = InitCommand(CommandType.WakeUp)
             main.InvokeAction(Of CommandStartedEventArgs)(AddressOf OnCommandStarted, New CommandStartedEventArgs(mCommand))
             Try
-                bRet = mWakeUP()
+                bRet = mWakeUp()
                 If Not bRet Then mException = mRequest.Exception
             Catch ex As StatusException
                 mException = ex
@@ -595,7 +595,7 @@ Public Class BoxCommand
             Dim bRet As Boolean = InitCommand(CommandType.RCCommand)
             main.InvokeAction(Of CommandStartedEventArgs)(AddressOf OnCommandStarted, New CommandStartedEventArgs(mCommand))
             Try
-                bRet = mRCommand(Code)
+                bRet = mRCCommand(Code)
                 If Not bRet Then mException = mRequest.Exception
             Catch ex As StatusException
                 mException = ex
@@ -791,7 +791,7 @@ Public Class BoxCommand
                 Return mReadE2Status(Status)
         End Select
     End Function
-    Private Function mWakeUP() As Boolean
+    Private Function mWakeUp() As Boolean
         Select Case mBox.Enigma
             Case 1
                 Return mWakeUpE1()
@@ -823,12 +823,12 @@ Public Class BoxCommand
                 Return mSetE2Mute()
         End Select
     End Function
-    Private Function mRCommand(ByVal Code As Links.RCCommandCode) As Boolean
+    Private Function mRCCommand(ByVal Code As Links.RCCommandCode) As Boolean
         Select Case mBox.Enigma
             Case 1
-                Return mRCommandE1(Code)
+                Return mRCCommandE1(Code)
             Case Else
-                Return mRCommandE2(Code)
+                Return mRCCommandE2(Code)
         End Select
     End Function
     Private Function mGetCurrentService(ByVal Ch As Channel) As Boolean
@@ -863,7 +863,7 @@ Public Class BoxCommand
                 Return mZAPE2Service(ch)
         End Select
     End Function
-#Region "Sub functions"
+#Region "E1"
     Private Function mReadE1Signal(ByRef Signal As BoxSignal) As Boolean
         If Not mRequest.Open("satFinder") Then Return False
         If Not ResponseParser.ParseE1Signal(mRequest.Result, Signal) Then Return False
@@ -899,7 +899,7 @@ Public Class BoxCommand
         If Not mRequest.Open("setVolume?mute=undefined") Then Return False
         Return True
     End Function
-    Private Function mRCommandE1(ByVal Code As Links.RCCommandCode) As Boolean
+    Private Function mRCCommandE1(ByVal Code As Links.RCCommandCode) As Boolean
         ' Code is an enum, so concatenation appends its numeric value.
         If Not mRequest.Open("cgi-bin/rc?" & Code) Then Return False
         Return True
@@ -1033,7 +1033,7 @@ Public Class BoxCommand
         If Not ResponseParser.ParseE2Volume(mRequest.Result, Vol, Mt) Then Return False
         Return True
     End Function
-    Private Function mRCommandE2(ByVal Code As Links.RCCommandCode) As Boolean
+    Private Function mRCCommandE2(ByVal Code As Links.RCCommandCode) As Boolean
         If Not mRequest.Open("web/remotecontrol?command=" & Code) Then Return False
         If Not ResponseParser.ParseE2RCCommand(mRequest.Result) Then Return False
         Return True
