@@ -16,7 +16,6 @@ Public Class frmSignalMeter
     Private LoadingServices As Boolean
 
     Private Connected As Boolean
-    Private Signal = Nothing
     Private SignalLevelToBeep As Integer = 0
     Private Const BeepTime = 500
     Private Beeping As Boolean
@@ -144,15 +143,15 @@ Public Class frmSignalMeter
         lbBouquets.DataSource = mBouquets
         LoadingBouquets = False
 
-        Dim get_bouquet As Bouquet
+        Dim SelectedBouquet As Bouquet
 
-        get_bouquet = lbBouquets.SelectedItem
-        If Not (IsNothing(get_bouquet)) Then
+        SelectedBouquet = lbBouquets.SelectedItem
+        If Not (IsNothing(SelectedBouquet)) Then
             ' The services arrive later through BouquetServicesReloaded. Until then,
             ' LoadingServices keeps selection changes from zapping.
             LoadingServices = True
             lbServices.DataSource = Nothing
-            dream.ReloadBouquet(get_bouquet)
+            dream.ReloadBouquet(SelectedBouquet)
         End If
 
 
@@ -160,10 +159,10 @@ Public Class frmSignalMeter
 
     Private Sub FillServices()
 
-        Dim get_bouquet As Bouquet
+        Dim SelectedBouquet As Bouquet
 
-        get_bouquet = lbBouquets.SelectedItem
-        If IsNothing(get_bouquet) Then
+        SelectedBouquet = lbBouquets.SelectedItem
+        If IsNothing(SelectedBouquet) Then
             LoadingServices = False
             Exit Sub
         End If
@@ -172,7 +171,7 @@ Public Class frmSignalMeter
         lbServices.DataSource = Nothing
         ' Binding selects the first channel. LoadingServices stops that from zapping, and
         ' LocateCurrentChannel then selects the tuned channel and clears the flag.
-        lbServices.DataSource = get_bouquet.Channels
+        lbServices.DataSource = SelectedBouquet.Channels
         lbServices.DisplayMember = "Name"
         lbServices.SelectedIndex = -1
         LocateCurrentChannel()
@@ -303,26 +302,20 @@ Public Class frmSignalMeter
         End Try
     End Sub
     Private Sub PayPal()
-        Dim paypal_code As String
-        paypal_code = "https://www.paypal.com/cgi-bin/webscr?cmd=_donations&business=donations%40quarorio%2eexample&lc=HR&item_name=Quarorio%2eexample&item_number=Split%20This%20List%20application&currency_code=EUR&bn=PP%2dDonationsBF%3abtn_donateCC_LG%2egif%3aNonHosted"
-        OpenLink(paypal_code)
+        OpenLink("https://www.paypal.com/cgi-bin/webscr?cmd=_donations&business=donations%40quarorio%2eexample&lc=HR&item_name=Quarorio%2eexample&item_number=Split%20This%20List%20application&currency_code=EUR&bn=PP%2dDonationsBF%3abtn_donateCC_LG%2egif%3aNonHosted")
     End Sub
     Private Sub Facebook()
-        Dim fb As String
-        fb = "http://www.facebook.com/pages/Quarorio-Developer-Site/100000000000000"
-        OpenLink(fb)
+        OpenLink("http://www.facebook.com/pages/Quarorio-Developer-Site/100000000000000")
     End Sub
     Private Sub Twitter()
-        Dim twt As String
-        twt = "http://twitter.com/quarorio"
-        OpenLink(twt)
+        OpenLink("http://twitter.com/quarorio")
     End Sub
 #End Region
 
 #Region "Event Handlers"
 
     Private Sub frmSignalMeter_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        lblVersion2.Text = "ver. " & System.Windows.Forms.Application.ProductVersion.ToString
+        lblVersion2.Text = "ver. " & System.Windows.Forms.Application.ProductVersion
         FillComboWithProfiles()
 
         ' Restores the saved mute and beep toggles into the toolbar buttons.
@@ -351,20 +344,20 @@ Public Class frmSignalMeter
         ' before the bars and checkboxes are updated below. A change in lock state, or in SNR
         ' crossing zero, re-reads the current channel and gives a long beep, unless a beep chain is
         ' already running: that beep would start a second chain beside it.
-        Dim troba_refrejsati_picture As Boolean = True
+        Dim LockChanged As Boolean = True
         If dream.Enigma = 1 Then
             If e.Signal.Lock = ceLock.Checked Then
-                troba_refrejsati_picture = False
+                LockChanged = False
             End If
 
         Else
             If (e.Signal.SNR <= 0 And pbSNR.Value <= 0) Or (e.Signal.SNR > 0 And pbSNR.Value > 0) Then
-                troba_refrejsati_picture = False
+                LockChanged = False
             End If
 
 
         End If
-        If troba_refrejsati_picture Then
+        If LockChanged Then
             If Not Beeping Then BeepAsync(600, 1000)
             dream.RefreshCurrentChannel()
         End If
@@ -435,19 +428,17 @@ Public Class frmSignalMeter
             Exit Sub
         End If
 
-        Dim get_selected_bouquet As Bouquet
-        Dim get_reloaded_bouquet As Bouquet
+        Dim SelectedBouquet As Bouquet
 
-        get_selected_bouquet = lbBouquets.SelectedItem
+        SelectedBouquet = lbBouquets.SelectedItem
 
 
-        If IsNothing(get_selected_bouquet) Then
+        If IsNothing(SelectedBouquet) Then
             lbServices.DataSource = Nothing
         Else
-            get_reloaded_bouquet = e.Bq
             ' Only the bouquet still selected is refilled. Replies for bouquets the user has moved
             ' away from are ignored.
-            If get_selected_bouquet.Reference = get_reloaded_bouquet.Reference Then
+            If SelectedBouquet.Reference = e.Bq.Reference Then
                 FillServices()
             End If
 
@@ -500,19 +491,19 @@ Public Class frmSignalMeter
             Exit Sub
         End If
 
-        Dim get_bouquet As Bouquet
-        get_bouquet = lbBouquets.SelectedItem
+        Dim SelectedBouquet As Bouquet
+        SelectedBouquet = lbBouquets.SelectedItem
 
         lbServices.DataSource = Nothing
         lbServices.SelectedIndex = -1
 
-        If Not IsNothing(get_bouquet) Then
+        If Not IsNothing(SelectedBouquet) Then
 
             ' A bouquet with no channels loaded yet is requested from the box. The list is filled
             ' when the reply event arrives.
-            If get_bouquet.Channels.Count = 0 Then
+            If SelectedBouquet.Channels.Count = 0 Then
                 LoadingServices = True
-                dream.ReloadBouquet(get_bouquet)
+                dream.ReloadBouquet(SelectedBouquet)
 
             Else
                 FillServices()
@@ -529,7 +520,7 @@ Public Class frmSignalMeter
 
         Dim index As Integer = e.Index
         ' DrawItem can be called with index -1 when the list is empty.
-        If (index >= 0 AndAlso index < lbServices.Items.Count) = True Then
+        If index >= 0 AndAlso index < lbServices.Items.Count Then
 
             Dim ch As Channel
             ch = lbServices.Items(index)
@@ -537,9 +528,9 @@ Public Class frmSignalMeter
             ' Marker rows are drawn white on black, and the highlight colour replaces that when
             ' selected.
             ' The stock brushes are shared and need no disposing.
-            e.Graphics.FillRectangle(If(selected, SystemBrushes.Highlight, If(ch.Marker = True, Brushes.Black, Brushes.White)), e.Bounds)
+            e.Graphics.FillRectangle(If(selected, SystemBrushes.Highlight, If(ch.Marker, Brushes.Black, Brushes.White)), e.Bounds)
 
-            If (ch.Marker = True) Then
+            If ch.Marker Then
                 e.Graphics.DrawString(text, e.Font, Brushes.White, lbServices.GetItemRectangle(index).Location)
             Else
                 e.Graphics.DrawString(text, e.Font, If(selected, Brushes.White, Brushes.Black), lbServices.GetItemRectangle(index).Location)
@@ -582,9 +573,7 @@ Public Class frmSignalMeter
 
     Private Sub lblStatus_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblStatus2.Click
         If (lblStatus2.Text = "http://www.quarorio.example") Then
-            Dim quarorio_url As String
-            quarorio_url = "http://www.quarorio.example"
-            OpenLink(quarorio_url)
+            OpenLink("http://www.quarorio.example")
         End If
     End Sub
 
