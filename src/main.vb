@@ -108,7 +108,7 @@ Module main
                 SpeakVolume = 100
                 BeepSignal = False
 
-                Greska("Failed to read application settings from " & SettingsFile & "!" & Chr(13) & Chr(10) & ex.Message)
+                Greska("Failed to read application settings from " & SettingsFile & "!" & vbCrLf & ex.Message)
             End Try
         Else
             Dim r As DataRow
@@ -155,7 +155,7 @@ Module main
             dsProfiles.AcceptChanges()
             dsProfiles.WriteXml(SettingsFile)
         Catch ex As Exception
-            Greska("Failed to write application settings to " & SettingsFile & "!" & Chr(13) & Chr(10) & ex.Message)
+            Greska("Failed to write application settings to " & SettingsFile & "!" & vbCrLf & ex.Message)
         End Try
     End Sub
 
@@ -207,7 +207,7 @@ Module main
 
             Return True
         Catch ex As Exception
-            Greska(String.Format("Failed to add profile {0}!" & Chr(13) & Chr(10) & ex.Message, b.Name), "Error")
+            Greska(String.Format("Failed to add profile {0}!" & vbCrLf & ex.Message, b.Name), "Error")
             Return False
         End Try
     End Function
@@ -238,7 +238,7 @@ Module main
 
             Return True
         Catch ex As Exception
-            Greska(String.Format("Failed to add profile {0}!" & Chr(13) & Chr(10) & ex.Message, Name), "Error")
+            Greska(String.Format("Failed to add profile {0}!" & vbCrLf & ex.Message, Name), "Error")
             Return False
         End Try
     End Function
@@ -258,7 +258,7 @@ Module main
             Greska(String.Format("Profile {0} does not exists! Unable to delete it.", Name), "Error")
             Return False
         Catch ex As Exception
-            Greska(String.Format("Failed to delete profile {0}!" & Chr(13) & Chr(10) & ex.Message, Name), "Error")
+            Greska(String.Format("Failed to delete profile {0}!" & vbCrLf & ex.Message, Name), "Error")
             Return False
         End Try
     End Function
@@ -297,7 +297,7 @@ Module main
             Greska(String.Format("Old profile {0} does not exists!", OldName), "Error")
             Return False
         Catch ex As Exception
-            Greska(String.Format("Failed to save profile {0}!" & Chr(13) & Chr(10) & ex.Message, b.Name), "Error")
+            Greska(String.Format("Failed to save profile {0}!" & vbCrLf & ex.Message, b.Name), "Error")
             Return False
         End Try
     End Function
@@ -335,7 +335,7 @@ Module main
             Greska(String.Format("Old profile {0} does not exists!", OldName), "Error")
             Return False
         Catch ex As Exception
-            Greska(String.Format("Failed to save profile {0}!" & Chr(13) & Chr(10) & ex.Message, Name), "Error")
+            Greska(String.Format("Failed to save profile {0}!" & vbCrLf & ex.Message, Name), "Error")
             Return False
         End Try
     End Function
@@ -473,7 +473,7 @@ Module main
             sw.Write(FileContent)
             Return True
         Catch ex As Exception
-            If Not Quiet Then Greska("Writing file " & FullName & " failed!" & Chr(13) & Chr(10) & ex.Message)
+            If Not Quiet Then Greska("Writing file " & FullName & " failed!" & vbCrLf & ex.Message)
         Finally
             Try
                 sw.Close()
@@ -500,7 +500,7 @@ Module main
             End Try
         End If
 
-        For WebRetry As Integer = 1 To 3 Step 1
+        For WebRetry As Integer = 1 To 3
             Try
                 Dim result As String
                 Dim req As System.Net.HttpWebRequest = System.Net.HttpWebRequest.Create(VersionXmlURL)
@@ -516,15 +516,13 @@ Module main
                 resp.Close()
                 result = ResponseParser.SanitizeXmlString(result)
 
-                Dim DecimalSeperator As String = DecimalSeparator()
-
                 Dim doc As System.Xml.XmlDocument = New System.Xml.XmlDocument()
                 doc.Load(New IO.StringReader(result))
 
                 Dim node As System.Xml.XmlNodeList = doc.GetElementsByTagName("Version")
 
                 ' Compared part by part, so 2.0.0.10 is newer than 2.0.0.9.
-                If (New Version(node(0).InnerText.Replace(",", ".").Trim) > VerzijaAplikacije) = "true" Then
+                If New Version(node(0).InnerText.Replace(",", ".").Trim) > VerzijaAplikacije Then
                     Return True
                 Else
                     Return False
@@ -544,7 +542,7 @@ Module main
         Dim asyncResult As System.Runtime.Remoting.Messaging.AsyncResult = TryCast(result, System.Runtime.Remoting.Messaging.AsyncResult)
         Dim bCheck As Boolean
 
-        If Not IsNothing(asyncResult) = True AndAlso Not asyncResult.EndInvokeCalled = True Then
+        If Not IsNothing(asyncResult) AndAlso Not asyncResult.EndInvokeCalled Then
             delCheckVersion = CType(result.AsyncState, CheckVersionDelegate)
             bCheck = delCheckVersion.EndInvoke(result)
         End If
@@ -552,7 +550,7 @@ Module main
         CheckVersionResult = Nothing
 
         If bCheck Then
-            If MessageBox.Show("New version of the application is available." & Chr(13) & Chr(10) & "Would you like to update?", "Update application", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes = True Then
+            If MessageBox.Show("New version of the application is available." & vbCrLf & "Would you like to update?", "Update application", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                 UpdateVersionAsync()
             End If
         End If
@@ -563,9 +561,6 @@ Module main
         CheckVersionResult = delCheckVersion.BeginInvoke(callback, delCheckVersion)
     End Sub
     Private Function fncUpdateVersion() As Boolean
-        Dim directory As String = IO.Path.GetDirectoryName(Application.ExecutablePath)
-        Dim newFile As String = IO.Path.GetFileName(Application.ExecutablePath)
-
         If IO.File.Exists(Application.ExecutablePath & ".new") Then
             Try
                 IO.File.Delete(Application.ExecutablePath & ".new")
@@ -605,14 +600,14 @@ Module main
                 stream.Close()
                 fStream.Close()
             Catch ex As Exception
-                Greska("Error writing new version to disk!" & Chr(13) & Chr(10) & ex.Message)
+                Greska("Error writing new version to disk!" & vbCrLf & ex.Message)
 
                 Return False
             End Try
 
             webResponse.Close()
         Catch ex As Exception
-            Greska("Error downloading new version!" & Chr(13) & Chr(10) & ex.Message)
+            Greska("Error downloading new version!" & vbCrLf & ex.Message)
 
             Return False
         End Try
@@ -647,7 +642,7 @@ Module main
         Dim asyncResult As System.Runtime.Remoting.Messaging.AsyncResult = TryCast(result, System.Runtime.Remoting.Messaging.AsyncResult)
         Dim bCheck As Boolean
 
-        If Not IsNothing(asyncResult) = True AndAlso Not asyncResult.EndInvokeCalled = True Then
+        If Not IsNothing(asyncResult) AndAlso Not asyncResult.EndInvokeCalled Then
             delUpdateVersion = CType(result.AsyncState, UpdateVersionDelegate)
             bCheck = delUpdateVersion.EndInvoke(result)
         End If
@@ -655,7 +650,7 @@ Module main
         UpdateVersionResult = Nothing
 
         If bCheck Then
-            If MessageBox.Show("Update completed." & Chr(13) & Chr(10) & "Would you like to restart application?", "Update finished", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes = True Then
+            If MessageBox.Show("Update completed." & vbCrLf & "Would you like to restart application?", "Update finished", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                 Process.Start(Application.ExecutablePath)
                 Application.Exit()
             End If
@@ -668,8 +663,6 @@ Module main
     End Sub
 
     Public Sub InitStyle()
-        Dim ar As Configuration.AppSettingsReader = New Configuration.AppSettingsReader
-
         Application.EnableVisualStyles()
         Application.DoEvents()
     End Sub
