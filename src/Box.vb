@@ -202,7 +202,7 @@ Public Class Box
   Private Function IsValidHostname(ByVal hst As String) As Boolean
     Dim hostName As String = ""
     Try
-      hostName = Dns.GetHostEntry(hst).HostName.ToString()
+      hostName = Dns.GetHostEntry(hst).HostName
     Catch ex As Exception
       Return False
     End Try

@@ -21,8 +21,6 @@ Public Class BoxRequest
     ''' </summary>
     Private ThreadLock As New Object
 
-    Private st As New Stopwatch()
-
     Private cr As Net.NetworkCredential
 
     Private mUsername As String
@@ -208,14 +206,14 @@ Public Class BoxRequest
     End Sub
 
     Private Sub OpenEnded(ByVal result As IAsyncResult)
-        Dim ar2 As Runtime.Remoting.Messaging.AsyncResult = TryCast(result, Runtime.Remoting.Messaging.AsyncResult) 'Attempt to cast to an asynchronous result.
+        Dim asyncResult As Runtime.Remoting.Messaging.AsyncResult = TryCast(result, Runtime.Remoting.Messaging.AsyncResult) 'Attempt to cast to an asynchronous result.
         ' EndInvoke may be called only once per BeginInvoke, and a second call throws
         ' InvalidOperationException.
-        If Not IsNothing(ar2) AndAlso (Not ar2.EndInvokeCalled) Then 'EndInvoke is not called -> we're in a blocking-thread, and therefor no OpenEnded() call is expected here.
+        If Not IsNothing(asyncResult) AndAlso (Not asyncResult.EndInvokeCalled) Then 'EndInvoke is not called -> we're in a blocking-thread, and therefor no OpenEnded() call is expected here.
             delOpen = DirectCast(result.AsyncState, OpenDelegate) 'This here is the delegate passed by BeginInvoke (Look at the arguments of OpenEnded: The second is AsyncState).
             ' Open catches its own exceptions, so EndInvoke returns the Boolean here. It is
             ' discarded.
-            Dim res As Boolean = delOpen.EndInvoke(result)
+            delOpen.EndInvoke(result)
         End If
         OpenResult = Nothing
     End Sub
@@ -260,7 +258,6 @@ Public Class BoxRequest
         End If
         mHttpWebRequest.Timeout = CInt(mTimeOut)
 
-        'ESM2-133
         If (mBox.Username <> mUsername Or mBox.Password <> mPassword) Then
             mUsername = mBox.Username
             mPassword = mBox.Password

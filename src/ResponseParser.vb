@@ -411,7 +411,6 @@ Module ResponseParser
 
         Try
             Output = ResponseParser.SanitizeXmlString(Output)
-            Dim Decimal_Separator As String = main.DecimalSeparator()
 
             Dim XmlDoc As New XmlDocument
             XmlDoc.XmlResolver = Nothing
@@ -445,7 +444,6 @@ Module ResponseParser
         Try
 
             Output = ResponseParser.SanitizeXmlString(Output)
-            Dim Decimal_Separator As String = main.DecimalSeparator()
 
             Dim XmlDoc As New XmlDocument
             Dim XmlResult As XmlNodeList
@@ -480,7 +478,6 @@ Module ResponseParser
         Try
 
             Output = ResponseParser.SanitizeXmlString(Output)
-            Dim Decimal_Separator As String = main.DecimalSeparator()
 
             Dim XmlDoc As New XmlDocument
             Dim XmlResult As XmlNodeList
@@ -514,7 +511,6 @@ Module ResponseParser
         Try
 
             Output = SanitizeXmlString(Output)
-            Dim Decimal_Separator As String = main.DecimalSeparator()
 
             Dim XmlDoc As New XmlDocument
             XmlDoc.XmlResolver = Nothing
@@ -538,7 +534,6 @@ Module ResponseParser
         Try
 
             Output = SanitizeXmlString(Output)
-            Dim Decimal_Separator As String = main.DecimalSeparator()
 
             Dim XmlDoc As New XmlDocument
             XmlDoc.XmlResolver = Nothing
@@ -570,7 +565,6 @@ Module ResponseParser
 
 
             Output = SanitizeXmlString(Output)
-            Dim Decimal_Separator As String = main.DecimalSeparator()
 
             Dim XmlDoc As New XmlDocument
             XmlDoc.XmlResolver = Nothing
@@ -598,7 +592,6 @@ Module ResponseParser
         Try
 
             Output = SanitizeXmlString(Output)
-            Dim Decimal_Separator As String = main.DecimalSeparator()
 
             Dim XmlDoc As New XmlDocument
             XmlDoc.XmlResolver = Nothing
